@@ -1,0 +1,119 @@
+Imports App.Holders
+Imports Westwind.Utilities.Configuration
+
+Namespace CabineTRACK_Host_UI
+''' <summary>
+''' Each public property is a setting that the provider built below reads and writes in the per-user
+''' settings file.
+''' </summary>
+Public Class StationConfiguration
+    Inherits AppConfiguration
+
+    Private Const DefaultSectionName As String = "CoreUI"
+    Private Const DefaultSettingsUpgraded As Boolean = False
+    Private Const DefaultStationViewOrder As String = ""
+    ''' <summary>
+    ''' ReadOnly rather than Const because a Rectangle structure cannot be a constant. The default
+    ''' window is at left 20 and top 24, and is 28 wide and 32 high.
+    ''' </summary>
+    Private ReadOnly DefaultBounds As Rectangle = New Rectangle(20, 24, 28, 32)
+    Private Const DefaultWindowState As FormWindowState = FormWindowState.Normal
+    Private Const DefaultKeepWindowOnTop As Boolean = False
+    Private Const DefaultMinimizeToSysTray As Boolean = False
+    Private Const DefaultCoreEndpointName As String = "NetNamedPipeBinding_ICabineTRACKHostService"
+    Private Const DefaultCoreMonitorEndpointName As String = "NetNamedPipeBinding_ICabineTRACKMonitorService"
+    ''' <summary>
+    ''' "." means the local machine, and SQLExpress is the named instance on it.
+    ''' </summary>
+    Private Const DefaultSQLDataSource As String = ".\SQLExpress"
+    Private Const DefaultSQLInitialCatalog As String = "CabineTRACK"
+    Private Const DefaultSQLIntegratedSecurity As Boolean = True
+    Private Const DefaultSQLUser As String = ""
+    Private Const DefaultSQLPassword As String = ""
+
+    ''' <summary>
+    ''' Defaults are applied here, so any setting absent from the file keeps its default value.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        'Apply the default settings.
+        Call SetDefaults()
+    End Sub
+
+    Public Property SettingsUpgraded As Boolean
+
+    Public Property StationViewOrder As String
+
+    Public Property Bounds As Rectangle
+
+    Public Property WindowState As FormWindowState
+
+    Public Property KeepWindowOnTop As Boolean
+
+    Public Property MinimizeToSysTray As Boolean
+
+    Public Property CoreEndpointName As String
+
+    Public Property CoreMonitorEndpointName As String
+
+    Public Property SQLDataSource As String
+
+    Public Property SQLInitialCatalog As String
+
+    Public Property SQLIntegratedSecurity As Boolean
+
+    Public Property SQLUser As String
+
+    Public Property SQLPassword As String
+
+    ''' <summary>
+    ''' This only resets the values in memory and does not save them.
+    ''' </summary>
+    Public Sub SetDefaults()
+        SettingsUpgraded = DefaultSettingsUpgraded
+
+        StationViewOrder = DefaultStationViewOrder
+        Bounds = DefaultBounds
+
+        WindowState = DefaultWindowState
+
+        KeepWindowOnTop = DefaultKeepWindowOnTop
+
+        MinimizeToSysTray = DefaultMinimizeToSysTray
+
+        CoreEndpointName = DefaultCoreEndpointName
+        CoreMonitorEndpointName = DefaultCoreMonitorEndpointName
+
+        SQLDataSource = DefaultSQLDataSource
+        SQLInitialCatalog = DefaultSQLInitialCatalog
+        SQLIntegratedSecurity = DefaultSQLIntegratedSecurity
+        SQLUser = DefaultSQLUser
+        SQLPassword = DefaultSQLPassword
+    End Sub
+
+    Protected Overrides Function OnCreateDefaultProvider(sectionName As String, configData As Object) As IConfigurationProvider
+        Dim Provider = New XmlFileConfigurationProvider(Of StationConfiguration)
+
+        ' The settings folder must exist before the file can be written there. CreateDirectory
+        ' also creates the missing parent folders.
+        If Not IO.Directory.Exists(SettingsFileLocator.GetSettingsFilePath()) Then
+            IO.Directory.CreateDirectory(SettingsFileLocator.GetSettingsFilePath())
+        End If
+
+        Dim FileName = New ConfigurationFileConfigurationProvider(Of StationConfiguration) _
+            With {.ConfigurationSection = sectionName}
+
+        With FileName
+            .ConfigurationFile = IO.Path.Combine(SettingsFileLocator.GetSettingsFilePath(), My.Resources.MODULE_NAME_UI_CoreConfigurationFileName)
+            ' The properties named by this resource are stored encrypted, using the key given on
+            ' the next line.
+            .PropertiesToEncrypt = My.Resources.MODULE_NAME_UI_ThrowExceptions
+            .EncryptionKey = My.Resources.MODULE_NAME_UI_RegistryThrowExceptions
+        End With
+
+        Return FileName
+    End Function
+
+End Class
+End Namespace

@@ -1,0 +1,188 @@
+Imports System.ServiceProcess
+Imports CabineTRACKHostLibrary
+Imports NorthernApex.Utility
+Imports Westwind.Utilities.Configuration
+
+Namespace CabineTRACK_Host_UI
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Sets a status label to running or stopped; the stopped state also gets a tooltip naming the
+    ''' service.
+    ''' </summary>
+    Private Sub ApplyUiStatus(ByVal lbl As ToolStripStatusLabel, ByVal serviceName As String, ByVal isRunning As Boolean)
+        ' Layout is suspended so the text, colour, image and visibility changes lay out once.
+        Me.SuspendLayout()
+        If isRunning Then
+            lbl.Text = serviceName & ": Running"
+            lbl.ForeColor = Color.Black
+            lbl.Image = My.Resources.check_icon_green
+            lbl.ToolTipText = Nothing
+            lbl.Visible = True
+        Else
+            lbl.Text = serviceName & ": Stopped"
+            lbl.ForeColor = Color.Gray
+            lbl.Image = My.Resources.x_icon_red
+            lbl.ToolTipText = "The " & serviceName & " service is not running."
+            lbl.Visible = True
+        End If
+        Me.ResumeLayout()
+        Me.PerformLayout()
+    End Sub
+
+    Private Sub ApplyMonitorStatus(ByVal lbl As ToolStripStatusLabel, ByVal serviceName As String, ByVal isRunning As Boolean)
+        Me.SuspendLayout()
+        If isRunning Then
+            lbl.Text = serviceName & ": Running"
+            lbl.ForeColor = Color.Black
+            lbl.Image = My.Resources.check_icon_green
+            lbl.ToolTipText = Nothing
+            lbl.Visible = True
+        Else
+            lbl.Text = serviceName & ": Stopped"
+            lbl.ForeColor = Color.Gray
+            lbl.Image = My.Resources.x_icon_red
+            lbl.Visible = True
+        End If
+        Me.ResumeLayout()
+        Me.PerformLayout()
+    End Sub
+
+    Protected Sub SaveWindowState()
+        ' When maximized or minimized, Bounds is not the normal size, so RestoreBounds is saved
+        ' instead.
+        If Me.WindowState = FormWindowState.Normal Then
+            App.Configuration.RememberBounds = Me.Bounds
+        Else
+            App.Configuration.RememberBounds = Me.RestoreBounds
+        End If
+        App.Configuration.RememberWindowState = Me.WindowState
+        App.Configuration.SavedSplitterDistance = Me.SplitContainer1.SplitterDistance
+        App.Configuration.SpecifyStationsListSize = Me.FrameStationsList.Size
+        Dim test As Boolean = App.Configuration.RememberAlarmPauseState
+    End Sub
+
+    Protected Sub RestoreWindowState()
+        Dim rect As Drawing.Rectangle = App.Configuration.RememberBounds
+        ' An empty rectangle means no bounds were saved yet, so the designer bounds are kept.
+        If Not rect.IsEmpty Then
+            Me.Bounds = App.Configuration.RememberBounds
+        End If
+        ' State is applied after bounds, so restoring from maximized returns to the saved normal
+        ' bounds.
+        Me.WindowState = App.Configuration.RememberWindowState
+        Me.SplitContainer1.SplitterDistance = App.Configuration.SavedSplitterDistance
+        Me.FrameStationsList.Size = App.Configuration.SpecifyStationsListSize
+    End Sub
+
+    Private Shared Sub SetCellColors(ByVal cell As DataGridViewCell, ByVal value As String, ByVal backColor As Color, ByVal foreColor As Color)
+        cell.Value = value
+        cell.Style.BackColor = backColor
+        cell.Style.ForeColor = foreColor
+    End Sub
+
+    ''' <summary>
+    ''' Same as the overload above, plus a cell tooltip.
+    ''' </summary>
+    Private Shared Sub SetCellColors(ByVal cell As DataGridViewCell, ByVal value As String, ByVal backColor As Color, ByVal foreColor As Color, ByVal tooltip As String)
+        SetCellColors(cell, value, backColor, foreColor)
+        cell.ToolTipText = tooltip
+    End Sub
+
+    Private Sub OnServiceStatusChanged(ByVal serviceName As String, ByVal status As ServiceControllerStatus)
+        If Me.InvokeRequired Then
+            ' Calls from a background thread are posted to the UI thread and this call returns at
+            ' once; the handler runs again there, where the InvokeRequired check is false.
+            Dim asyncResult As IAsyncResult = Me.BeginInvoke(New ServiceMonitor.StatusChangedDelegate(AddressOf OnServiceStatusChanged), serviceName, status)
+            Return
+        End If
+        Select Case serviceName
+            Case "CabineTRACKHostUI"
+                ' Reads the monitor's current Status instead of the status argument, so a queued
+                ' call acts on the latest state.
+                If _hostServiceMonitor.Status = ServiceControllerStatus.Running Then
+                    _coreUiControl = New CoreUIControl(App.Configuration.UiEndpoint)
+                    AddHandler _coreUiControl.ConnectionStatusChanged, AddressOf OnUiConnectionStatusChanged
+                    AddHandler StationChanged, AddressOf OnStationEvent
+                    ' Handlers are attached before Connect so the first connection status change
+                    ' is not missed.
+                    _coreUiControl.Connect()
+                    Return
+                End If
+                ' Null until the service has first been seen running; only handlers are detached
+                ' here.
+                If _coreUiControl IsNot Nothing Then
+                    RemoveHandler _coreUiControl.ConnectionStatusChanged, AddressOf OnUiConnectionStatusChanged
+                    RemoveHandler StationChanged, AddressOf OnStationEvent
+                End If
+                ApplyMonitorStatus(Me.tslUI, "UI", False)
+            Case "CabineTRACKHostMonitor"
+                If _monitorServiceMonitor.Status = ServiceControllerStatus.Running Then
+                    _coreMonitorControl = New CoreMonitorControl(App.Configuration.MonitorEndpoint)
+                    AddHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
+                    AddHandler StationAlarm, AddressOf OnStationAlarm
+                    _coreMonitorControl.Connect()
+                    Return
+                End If
+                If _coreMonitorControl IsNot Nothing Then
+                    RemoveHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
+                    RemoveHandler StationAlarm, AddressOf OnStationAlarm
+                End If
+                ApplyMonitorStatus(Me.tslMisc, "Monitor", False)
+        End Select
+    End Sub
+
+    Private Sub OnUiControlRefresh(ByVal sender As Object, ByVal e As EventArgs)
+        _coreUiControl.Refresh()
+    End Sub
+
+    Private Sub OnAlarmGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+        ' Column 0 holds the alarm key used to build the acknowledgement, so only clicks there
+        ' acknowledge.
+        If e.ColumnIndex = 0 Then
+            Dim observation As New AlarmObservation(Me.dgvAlarms.Item(0, e.RowIndex).Value.ToString(), "Operator", DateTime.Now)
+            ' The row changes only when the acknowledgement succeeds.
+            If _coreMonitorControl.AcknowledgeAlarm(observation) Then
+                ApplyAlarmState(Me.dgvAlarms.Rows(e.RowIndex), observation)
+            End If
+        End If
+    End Sub
+
+    Private Sub OnUiControlActivated(ByVal sender As Object, ByVal e As EventArgs)
+        _coreUiControl.SetActive(True)
+    End Sub
+
+    Private Sub OnUiConnectionStatusChanged(ByVal sender As Object, ByVal connected As Boolean)
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New CoreUIControl.ConnectionStatusChangedDelegate(AddressOf OnUiConnectionStatusChanged), sender, connected)
+            Return
+        End If
+        ApplyMonitorStatus(Me.tslUI, "UI Connection", connected)
+        Dim stations As List(Of StationInfo)
+        ' Lists are filled only on connect; on disconnect the existing rows stay as they are.
+        If connected Then
+            stations = _coreUiControl.GetStations()
+            For Each station As StationInfo In stations
+                UpdateStationRow(station)
+            Next
+        End If
+    End Sub
+
+    Private Sub OnMonitorConnectionStatusChanged(ByVal sender As Object, ByVal connected As Boolean)
+        If Me.InvokeRequired Then
+            Me.BeginInvoke(New CoreMonitorControl.ConnectionStatusChangedDelegate(AddressOf OnMonitorConnectionStatusChanged), sender, connected)
+            Return
+        End If
+        ApplyMonitorStatus(Me.tslMisc, "Monitor", connected)
+        Dim alarms As List(Of AlarmObservation)
+        If connected Then
+            alarms = _coreMonitorControl.GetAlarms()
+            For Each alarm As AlarmObservation In alarms
+                UpdateAlarmRow(alarm)
+            Next
+        End If
+    End Sub
+
+End Class
+End Namespace
