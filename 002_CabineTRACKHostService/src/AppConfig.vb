@@ -182,6 +182,12 @@ End Class
 
 Public Class App
     Public Shared Configuration As AppConfig = New AppConfig()
+
+    Public Shared ReadOnly Property Logger As RenleTro.Logger
+        Get
+            Return RenleTro.Logger.Instance
+        End Get
+    End Property
     ''' <summary>
     ''' The shared constructor runs once, before the first use of App, so every caller gets settings
     ''' already loaded through Initialize rather than bare defaults.

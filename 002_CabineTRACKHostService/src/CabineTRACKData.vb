@@ -200,7 +200,7 @@ Public Class CabineTRACKData
 				End If
 
 				'First see if the tag was already allocated to a station.
-				If TagObs.ObsType = TagObservation.enuObsType.TagLoadRequest Then
+				If TagObs.ObsType = TagObservation.ObservationType.TagLoadRequest Then
 					' Only load requests are checked for duplicates. If the check fails with an
 					' error, the tag counts as not a duplicate.
 					If AllocateDuplicateTag(TagObs.Tag) Then

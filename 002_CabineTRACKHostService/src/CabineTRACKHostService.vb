@@ -20,8 +20,8 @@ Public Class CabineTRACKHostService
     Shared Sub New()
         ' The shared constructor runs once per process, so each handler is attached only once,
         ' however many clients connect.
-        AddHandler StationList.Changed, AddressOf StationChangedEventHandler
-        AddHandler CTDB.DuplicateTagProduced, AddressOf DuplicateTagProduced
+        AddHandler SystemManager.StationChanged, AddressOf StationChangedEventHandler
+        AddHandler SystemManager.DuplicateTagProduced, AddressOf DuplicateTagProduced
     End Sub
 
     ' Implementation of methods from the contract.
@@ -56,15 +56,15 @@ Public Class CabineTRACKHostService
     End Sub
 
     Public Function GetAllStations() As List(Of CabineTRACKHostLibrary.StationInfo) Implements CabineTRACKHostLibrary.ICabineTRACKHostService.GetAllStations
-        Return StationList.GetAll
+        Return SystemManager.GetAllStations
     End Function
 
     Public Function UpdateStationList() As Boolean Implements CabineTRACKHostLibrary.ICabineTRACKHostService.UpdateStationList
-        Return StationList.UpdateFromDatabase
+        Return SystemManager.UpdateStationList
     End Function
 
     Public Sub ForceSnapshotRefresh() Implements CabineTRACKHostLibrary.ICabineTRACKHostService.ForceSnapshotRefresh
-        CTDB.RefreshSnapshot()
+        SystemManager.ForceSnapshot()
     End Sub
 #End Region
 

@@ -35,7 +35,7 @@ Public Class DBEventLogger
             If mInLogging = 0 Then
                 mInLogging += 1
                 Try
-                    ret = clsCabineTRACK_DB.MsgLog(Timestamp, Level.ToString, String.Format(Fmt, Params))
+                    ret = DBManager.LogEvent(Timestamp, Level.ToString, String.Format(Fmt, Params))
                 Catch ex As Exception
                     ' oops - nothing we can do, especially if we try to log it YIKES!
                 End Try

@@ -57,7 +57,7 @@ Public Class DBManager
     Dim ret As New List(Of CabineTRACKHostLibrary.StationConfig)
 
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           ' CommandType is left as Text. A batch made of just a procedure name still executes that
@@ -96,7 +96,7 @@ Public Class DBManager
     Dim bLogEvent As Boolean = False
 
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           Using oCmd As SqlCommand = New SqlCommand("spLogEvent", oConn)
@@ -121,7 +121,7 @@ Public Class DBManager
 
     Dim TagCount As Integer = 0
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 
         Using oCmd As SqlCommand = New SqlCommand("spCheckForDuplicateTagID", oConn)
           oCmd.CommandType = CommandType.StoredProcedure
@@ -152,7 +152,7 @@ Public Class DBManager
 
     Dim TagCount As Integer = 0
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           Using oCmd As SqlCommand = New SqlCommand("spCheckForDuplicateTagUniqueID", oConn)
@@ -176,7 +176,7 @@ Public Class DBManager
     Dim SproutNonSprout As String = ""
     Dim SelectCount As Integer = 1
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           Using oCmd As SqlCommand = New SqlCommand("spInsertTagObservation", oConn)
@@ -255,7 +255,7 @@ Public Class DBManager
 
     Dim tagList As SortedList(Of Long, TagObservation) = New SortedList(Of Long, TagObservation)
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           Using oCmd As SqlCommand = New SqlCommand("spGetUnpostedTagObservations", oConn)
@@ -384,7 +384,7 @@ Public Class DBManager
 
     Dim bRet As Boolean = False
     Try
-      Using oConn As New SqlConnection(CabineTRACKWin32Service.ConnectString)
+      Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
         If TryOpenConnection(oConn, ErrMsg) Then
           Using oCmd As SqlCommand = New SqlCommand("spUpdateTagObsPostTime", oConn)

@@ -19,7 +19,7 @@ Public Class DBManager2
 
         ' Compare returns less than 1 when Now is earlier than or equal to the configured
         ' date, so this step runs only until that date has passed.
-        If DateTime.Compare(Now, App.Configuration.DeleteRFIDAfterYear) < 1 Then
+        If DateTime.Compare(Now, App.Configuration.RFIDExportBackupLogStopTime) < 1 Then
             DeleteRFIDExportRecord(RFIDExport)
         End If
 
@@ -43,8 +43,8 @@ Public Class DBManager2
                 Number_Sql(RFIDExport.ReadLocation, 1, False),
                 Number_Sql(RFIDExport.ItemNumber, 1, False),
                 Number_Sql(RFIDExport.GroupId, 1, False),
-                Number_Sql(RFIDExport.BucketNumber, 1, False),
-                Number_Sql(RFIDExport.TagNumber, 1, False),
+                Number_Sql(RFIDExport.Code1, 1, False),
+                Number_Sql(RFIDExport.Code2, 1, False),
                 Text_Sql(RFIDExport.Flag1),
                 Number_Sql(RFIDExport.UserId, 1, False),
                 Sql_Date(RFIDExport.SentDate),

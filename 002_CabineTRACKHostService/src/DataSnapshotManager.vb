@@ -130,7 +130,7 @@ Public Class DataSnapshotManager : Inherits ThreadManager
                     If BulkCopySnapshotTables() Then
                         ' The daily time is reread from configuration after each success, so a
                         ' change takes effect from the next run.
-                        mNextCopyHostTableTime = GetNextDailyDSTime(Host(App.Configuration).DataSnapshotTime)
+                        mNextCopyHostTableTime = GetNextDailyDSTime(App.Configuration.SnapshotTimeofDay)
                         mConsecutiveFailedAttempts = 0
                     Else
                         mConsecutiveFailedAttempts += 1
@@ -138,7 +138,7 @@ Public Class DataSnapshotManager : Inherits ThreadManager
                         ' row falls back to the next daily time and clears the count, so a lasting
                         ' fault costs at most four attempts per day.
                         If mConsecutiveFailedAttempts > 3 Then
-                            mNextCopyHostTableTime = GetNextDailyDSTime(Host(App.Configuration).DataSnapshotTime)
+                            mNextCopyHostTableTime = GetNextDailyDSTime(App.Configuration.SnapshotTimeofDay)
                             App.Logger.IfLog(LogLevel.Error).Add("Consecutive DataSnapshotManager failed attempts=[" _
                                                                  & mConsecutiveFailedAttempts & "].  Window for next data snapshot copy set to [" _
                                                                  & mNextCopyHostTableTime.ToString & "].").Write()
@@ -285,7 +285,7 @@ Public Class DataSnapshotManager : Inherits ThreadManager
                             Dim dtStart As DateTime = DateTime.UtcNow
                             ' Batch size and timeout are read from configuration for each table,
                             ' so a change made during a run applies to the tables still to come.
-                            Dim bResult = SqlHelper.BulkCopyTable(srcConn, dstConn, TableName, Host(App.Configuration).SqlBulkCopyBatchSize, Host(App.Configuration).SqlBulkCopyTimeout)
+                            Dim bResult = SqlHelper.BulkCopyTable(srcConn, dstConn, TableName, App.Configuration.BulkCopyBatchSize, App.Configuration.BulkCopyTimeout)
                             App.Logger.IfLog(LogLevel.Normal).Add("Copy table for [" _
                                                & TableName & "] returned [" & If(bResult, "Success", "Fail") _
                                                & "] copy duration=[" & (DateTime.UtcNow - dtStart).ToString() & "].").Write()

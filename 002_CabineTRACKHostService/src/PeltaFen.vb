@@ -159,3 +159,10 @@ Public Class RFIDExportDetail
         Flag1 = ACF.Flag1
     End Sub
 End Class
+
+''' <summary>
+''' A record's detail lines.
+''' </summary>
+Public Class RFIDExportSubCodePack
+    Inherits List(Of RFIDExportDetail)
+End Class

@@ -46,14 +46,14 @@ Public Class RFIDExportDBManager
                     If Me.mUnpostedTagObservations IsNot Nothing Then
                         For Each TagObs In mUnpostedTagObservations
                             If TagObs Is Nothing Then
-                                RemoveObservation(TagObs.RecordId)
+                                CabineTRACK_Host_Service.DBManager.UpdateTagObservationPostDate(TagObs.RecordId)
                                 Continue For
                             End If
                             Dim RFIDExpRec = Me.TryConvertTagObservationToRFIDExportRecord(TagObs)
                             ' An observation is removed only after its record was written, so a
                             ' failed record stays unposted and is retried on a later pass.
                             If Me.LogRFIDExportRecord(RFIDExpRec) = True Then
-                                RemoveObservation(TagObs.RecordId)
+                                CabineTRACK_Host_Service.DBManager.UpdateTagObservationPostDate(TagObs.RecordId)
                             Else
                                 'Posting failed. Database connection was lost.
                                 DbManager.Dispose()
@@ -79,8 +79,26 @@ Public Class RFIDExportDBManager
         LogMethod()
     End Sub
 
+    Public Shared Function CreateInstance() As RFIDExportDBManager
+        Return New RFIDExportDBManager()
+    End Function
+
+    Public Sub Initialize()
+        InitManager()
+        StartThread()
+    End Sub
+
+    Public Sub Terminate()
+        StopThread(Threading.Timeout.Infinite)
+        ShutdownManager()
+    End Sub
+
+    Private Function GetConnectionString() As String
+        Return ConfigHelper.GetRFIDExportConnectionString()
+    End Function
+
     Protected Sub InitManager()
-        Me.DbManager = New DBManager2
+        Me.DbManager = DBManager2.GetInstance()
         ToLog(RenleTro.Logger.LogLevel.Trace, "RFIDExport results buffer replay manager thread started.")
     End Sub
 
@@ -94,7 +112,7 @@ Public Class RFIDExportDBManager
             ' Cleared first so that a failed retrieve leaves Nothing rather than the previous
             ' batch, which would otherwise be posted a second time.
             Me.mUnpostedTagObservations = Nothing
-            Me.DbManager.GetTagObservations(100, Me.mUnpostedTagObservations)
+            CabineTRACK_Host_Service.DBManager.GetUnpostedTagObservations(100, Me.mUnpostedTagObservations)
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|Retrieve100UnpostedTagObservations|Unhandled exception: {0}", ex)
         End Try
@@ -103,7 +121,7 @@ Public Class RFIDExportDBManager
     Protected Function RetrieveNextUnpostedTagObservation() As RenleTro.CabineTRACK.AWC.TagObservation
         Try
             Dim Observation As RenleTro.CabineTRACK.AWC.TagObservation = Nothing
-            Me.DbManager.GetNextTagObservation(Observation)
+            CabineTRACK_Host_Service.DBManager.GetNextUnpostedTagObservation(Observation)
             Return Observation
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|RetrieveNextUnpostedTagObservation|Unhandled exception: {0}", ex)
@@ -116,7 +134,7 @@ Public Class RFIDExportDBManager
         Try
             Dim RFIDExpRec As RFIDExportRecord
             With TagObs
-                RFIDExpRec = New RFIDExportRecord(.Timestamp, CInt(RenleTro.CabineTRACK.AWC.TagObservation.GetProviderBasedScrap(TagObs)))
+                RFIDExpRec = New RFIDExportRecord(.Timestamp, .Tag)
                 RFIDExpRec.ReadLocation = GetReadLocation(TagObs)
                 RFIDExpRec.RecordType = RenleTro.CabineTRACK.AWC.TagObservation.GetAWCRecordTypeForLegacyRecordType(TagObs)
                 RFIDExpRec.GroupId = .GroupId
@@ -130,7 +148,7 @@ Public Class RFIDExportDBManager
                     If .SubCodes.Count > 0 Then
                         RFIDExpRec.Detail = New RFIDExportSubCodePack
                         For Each SCF In .SubCodes
-                            RFIDExpRec.Detail.Add(RenleTro.CabineTRACK.AWC.TagObservation.GetAWCSubCodeFlagForLegacySubCodeFlag(SCF))
+                            RFIDExpRec.Detail.Add(New RFIDExportDetail(RenleTro.CabineTRACK.AWC.TagObservation.GetAWCSubCodeFlagForLegacySubCodeFlag(SCF)))
                         Next
                     End If
                 End If
@@ -161,7 +179,7 @@ Public Class RFIDExportDBManager
     Protected Function LogRFIDExportRecord(ByVal RFIDExpRec As RFIDExportRecord) As Boolean
         If RFIDExpRec Is Nothing Then Return False
         Try
-            Dim result As Boolean = Me.DbManager.LogRFIDExportRecord(RFIDExpRec)
+            Dim result As Boolean = Me.DbManager.InsertRFIDExportRecord(RFIDExpRec)
             Return result
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|LogRFIDExportRecord|Unhandled exception: {0}", ex)

@@ -1,5 +1,5 @@
 Imports CabineTRACKHostLibrary
-Imports NorthernApex.NAAP
+Imports RenleTro.NAAP
 
 ''' <summary>
 ''' Station link over a session. Messages are sent and received only on the channel numbered
@@ -133,10 +133,10 @@ Public Class StationCommNAAPv2
         If Rpy.WaitSuccess(5000, False) Then
             RPYPayload = Rpy.RPYPayload
             If RPYPayload Is Nothing Then
-                Log(NorthernApex.Logger.LogLevel.Warning, "No RPYPayload after WaitSuccess")
+                Log(RenleTro.Logger.LogLevel.Warning, "No RPYPayload after WaitSuccess")
             End If
         Else
-            Log(NorthernApex.Logger.LogLevel.Warning, "WaitSuccess failed, session state {0}", mSession.State.ToString())
+            Log(RenleTro.Logger.LogLevel.Warning, "WaitSuccess failed, session state {0}", mSession.State.ToString())
         End If
 
         Return True

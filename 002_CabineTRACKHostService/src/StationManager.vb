@@ -211,18 +211,18 @@ Public Class StationManager
 			Call mRFIDExportDBMgr.Initialize()
 
 			'INITIALIZE THE NAAP AND TCP SERVERS
-			mNAAPListener = Listener.Create(IPAddress.Any, App.Configuration.ListenerPort)
+			mNAAPListener = Listener.Create(IPAddress.Any, App.Configuration.ListenPort)
 			Call mNAAPListener.Start()
 			Call mNAAPListener.BeginAcceptSession(AddressOf mNAAPListener_AsyncCallback, mNAAPListener)
 			' THE TCP LISTENER USES THE PORT AFTER THE NAAP PORT. FOR EXAMPLE, LISTENERPORT 5000
 			' GIVES NAAP ON 5000 AND TCP ON 5001.
-			mTcpListener = New TcpListener(System.Net.IPAddress.Any, App.Configuration.ListenerPort + 1)
+			mTcpListener = New TcpListener(System.Net.IPAddress.Any, App.Configuration.ListenPort + 1)
 			mTcpListener.Start()
 			Call mTcpListener.BeginAcceptSocket(AddressOf mTcpListener_AsyncCallback, mTcpListener)
-			AddHandler CabineTRACKData.StationAWC.ClientStatusUpdated, AddressOf OnStationAWC_ClientStatusUpdated
-			AddHandler CabineTRACKData.StationAWC.ClientTagObsReceived, AddressOf OnStationAWC_ClientTagObsReceived
-			AddHandler CabineTRACKData.StationAWC.ClientConnectionChange, AddressOf OnStationAWC_ClientConnectionChange
-			AddHandler CabineTRACKData.StationAWC.DuplicateTagProduced, AddressOf OnStationAWC_DuplicateTagProduced
+			AddHandler CabineTRACKData.ClientStatusUpdate, AddressOf OnStationAWC_ClientStatusUpdated
+			AddHandler CabineTRACKData.ClientTagObsReceived, AddressOf OnStationAWC_ClientTagObsReceived
+			AddHandler CabineTRACKData.ClientConnectionChanged, AddressOf OnStationAWC_ClientConnectionChange
+			AddHandler CabineTRACKData.DuplicateTagProduced, AddressOf OnStationAWC_DuplicateTagProduced
 
 			' THE TIMER ONLY SETS AN EVENT EVERY 60000 MS (ONE MINUTE). THE IDLE CHECK ITSELF RUNS
 			' ON THE MANAGER THREAD.
@@ -248,12 +248,12 @@ Public Class StationManager
 		mShutdownInProgress = True
 
 		'DETACH THE STATION EVENT HANDLERS
-		RemoveHandler CabineTRACKData.StationAWC.ClientStatusUpdated, AddressOf OnStationAWC_ClientStatusUpdated
+		RemoveHandler CabineTRACKData.ClientStatusUpdate, AddressOf OnStationAWC_ClientStatusUpdated
 		' MSHUTDOWNINPROGRESS IS SET FIRST, SO ACCEPT CALLBACKS FIRED WHILE THE LISTENERS CLOSE
 		' RETURN WITHOUT ENDING OR RE-ARMING THE ACCEPT.
-		RemoveHandler CabineTRACKData.StationAWC.ClientTagObsReceived, AddressOf OnStationAWC_ClientTagObsReceived
-		RemoveHandler CabineTRACKData.StationAWC.ClientConnectionChange, AddressOf OnStationAWC_ClientConnectionChange
-		RemoveHandler CabineTRACKData.StationAWC.DuplicateTagProduced, AddressOf OnStationAWC_DuplicateTagProduced
+		RemoveHandler CabineTRACKData.ClientTagObsReceived, AddressOf OnStationAWC_ClientTagObsReceived
+		RemoveHandler CabineTRACKData.ClientConnectionChanged, AddressOf OnStationAWC_ClientConnectionChange
+		RemoveHandler CabineTRACKData.DuplicateTagProduced, AddressOf OnStationAWC_DuplicateTagProduced
 
 		'TERMINATE THE LISTENERS
 		mNAAPListener.Dispose()
@@ -298,7 +298,7 @@ Public Class StationManager
                         ' LISTENER, SO ONE BAD CONNECTION DOES NOT END ACCEPTING. IF RE-ARMING
                         ' FAILS, NO FURTHER CONNECTIONS ARE ACCEPTED ON THIS PORT.
                         sock = list.EndAcceptSocket(ar)
-                        NewStationControl(New CabineTRACKHostLibrary.StationComm(sock))
+                        NewStationControl(New StationCommXml(sock))
 
                     Catch ex As Exception
 
@@ -342,7 +342,7 @@ Public Class StationManager
                         ' AS WITH TCP, ONE FAILED SESSION IS LOGGED AND THE LISTENER IS RE-ARMED
                         ' SEPARATELY.
                         sess = list.EndAcceptSession(ar)
-                        NewStationControl(New CabineTRACKHostLibrary.StationComm(sess))
+                        NewStationControl(New StationCommNAAPv2(sess))
 
                     Catch ex As Exception
 
@@ -436,7 +436,7 @@ Public Class StationManager
 		Try
 
 			'LOAD THE STATION LIST FROM THE DB
-			StnList = RFIDExportDBManager.GetStations
+			StnList = DBManager.GetStationList
 			If (StnList.Count > 0) Then
 
 				' THE LIST IS REPLACED ONLY WHEN THE DATABASE RETURNS AT LEAST ONE STATION. AN
@@ -488,7 +488,7 @@ Public Class StationManager
 
 				' THE DATABASE READ HAPPENS WHILE THE LIST IS LOCKED. LOOKUPS FROM ACCEPT
 				' CALLBACKS AND STATION CLIENT EVENTS WAIT UNTIL THE WHOLE RECONCILE FINISHES.
-				StnList = RFIDExportDBManager.GetStations
+				StnList = DBManager.GetStationList
 				' RECONCILES IN THREE PASSES KEYED ON CLIENTACCT: UPDATE MATCHES, REMOVE ENTRIES
 				' MISSING FROM THE DATABASE, THEN ADD NEW ONES. REMOVALS ARE COLLECTED FIRST
 				' BECAUSE REMOVING FROM A LIST DURING FOR EACH THROWS INVALIDOPERATIONEXCEPTION.
@@ -754,7 +754,7 @@ Public Class StationManager
 				Call LogTagObservation(TagObs)
 
 				'SIGNAL THE DATABASE MANAGER
-				mRFIDExportDBMgr.SignalNewData()
+				mRFIDExportDBMgr.SetNewObservationsAvailable()
 
 			Catch ex As Exception
 

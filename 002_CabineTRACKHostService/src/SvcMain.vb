@@ -29,8 +29,12 @@ Public Class SvcMain
             System.Diagnostics.EventLog.CreateEventSource(EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME)
         End If
         ' Caps the log at 4096 KB, which is 4 MB, and writes the setting only when it differs.
+        ' An event log that keeps no size policy (Mono's) refuses the setting.
         If Me.EventLog.MaximumKilobytes <> 4096 Then
-            Me.EventLog.MaximumKilobytes = 4096
+            Try
+                Me.EventLog.MaximumKilobytes = 4096
+            Catch ex As NotSupportedException
+            End Try
         End If
     End Sub
 
@@ -44,7 +48,7 @@ Public Class SvcMain
 
         Logger.Log(Logger.LogLevel.DEBUG_DETAILED_DIAGNOSTIC, "Loading configuration from {0}", AppDomain.CurrentDomain.SetupInformation.ApplicationBase, AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
         If App.Configuration.Read() Then
-            Logger.SetInstance(New Logger(Logger.LogLevel.DEBUG_HIGH_LEVEL_DIAGNOSTIC, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
+            Logger.SetInstance(New DBEventLogger(Logger.LogLevel.DEBUG_HIGH_LEVEL_DIAGNOSTIC, New Logger(Logger.LogLevel.DEBUG_HIGH_LEVEL_DIAGNOSTIC, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME)))
         Else
             Logger.SetInstance(New Logger(Logger.LogLevel.DEBUG_HIGH_LEVEL_DIAGNOSTIC, EVENTLOGGER_SOURCE, EVENTLOGGER_LOGNAME))
         End If
@@ -172,10 +176,10 @@ Public Class SystemManager
         AddHandler mStnMgr.StationChanged, AddressOf mStnMgr_StationChanged
         AddHandler mStnMgr.DuplicateTagProduced, AddressOf mStnMgr_DuplicateTagProduced
         mStnMgr.StartThread()
-        mStnMgr.ProcessNewStationList()
+        mStnMgr.UpdateStationList()
 
         ' Start the Data Snapshot manager
-        mDataSnapshotMgr = New DataSnapshotManager(Configuration.DataSnapshotDirectoryPath, Configuration.DataSnapshotFilePrefix, New List(Of String)(App.Configuration.DataSnapshotDelay.Split(New Char() {","c})))
+        mDataSnapshotMgr = New DataSnapshotManager(ConfigHelper.GetSevFloorConnectionString(), ConfigHelper.GetSnapshotConnectionString(), New List(Of String)(App.Configuration.SnapshotTableNames.Split(New Char() {","c})))
         mDataSnapshotMgr.StartThread()
     End Sub
 
@@ -184,7 +188,7 @@ Public Class SystemManager
     ''' </summary>
     Public Shared Function GetAllStations() As List(Of StationInfo)
         If mStnMgr IsNot Nothing Then
-            Return mStnMgr.GetAllStations()
+            Return mStnMgr.GetStationList()
         Else
             Return New List(Of StationInfo)
         End If
@@ -195,7 +199,7 @@ Public Class SystemManager
     ''' </summary>
     Public Shared Sub ForceSnapshot()
         If mDataSnapshotMgr IsNot Nothing Then
-            mDataSnapshotMgr.TriggerSnapshot()
+            mDataSnapshotMgr.PerformDataSnapshotNow()
         End If
     End Sub
 
@@ -203,7 +207,7 @@ Public Class SystemManager
     Public Shared Function UpdateStationList() As Boolean
         ' True only means the station manager existed and was asked to reprocess its list.
         If mStnMgr IsNot Nothing Then
-            mStnMgr.ProcessNewStationList()
+            mStnMgr.UpdateStationList()
             Return True
         Else
             Return False
