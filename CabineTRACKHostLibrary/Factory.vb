@@ -35,6 +35,7 @@ End Class
 Public NotInheritable Class CustomConstants
     Public Const NtStationConfigFldName As String = "StationName"
     Public Const NtStationConfigFldDescription As String = "Description"
+    Public Const NtStationConfigFldIPAddress As String = "IPAddress"
     Public Const NtStationConfigFldLocationID As String = "LocationID"
     Public Const NtStationConfigFldStationID As String = "StationID"
     Public Const NtStationConfigFldStationAlias As String = "StationAlias"
@@ -190,9 +191,18 @@ Public Module CabTrackFactory
         Return MakeParam(Name, SqlDbType.DateTime2, Value, chkForgiving, Function(v) System.Convert.ToDateTime(v))
     End Function
 
-    ''' <summary>A table-valued parameter; Nothing sends an empty table.</summary>
-    Public Function GetStructuredParam(Name As String, Value As DataTable) As SqlParameter
-        Return New SqlParameter(Name, SqlDbType.Structured) With {.Value = Value}
+    ''' <summary>A table-valued parameter of sub-codes (Code1, Code2, Flag1); Nothing sends no rows.</summary>
+    Public Function GetStructuredParam(Name As String, CodeFlags As IEnumerable(Of TagObservation.AWCCodeFlag)) As SqlParameter
+        Dim Table As New DataTable()
+        Table.Columns.Add("Code1", GetType(String))
+        Table.Columns.Add("Code2", GetType(String))
+        Table.Columns.Add("Flag1", GetType(Boolean))
+        If CodeFlags IsNot Nothing Then
+            For Each CodeFlag In CodeFlags
+                Table.Rows.Add(CodeFlag.Code1, CodeFlag.Code2, CodeFlag.Flag1)
+            Next
+        End If
+        Return New SqlParameter(Name, SqlDbType.Structured) With {.Value = Table, .TypeName = "AwcCodeFlagList"}
     End Function
 
     Public Function AddTagObservationCommandParams() As SqlCommand

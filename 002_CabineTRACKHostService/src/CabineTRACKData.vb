@@ -37,6 +37,7 @@ Public Class CabineTRACKData
 		Dim ibr As New RFIDItemBaseRecord
 		Using conn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 			Using cmd As New SqlCommand(RFIDConstants.ProcNameGetItemBaseRecord, conn)
+				cmd.CommandType = CommandType.StoredProcedure
 				Dim ItemBaseParm As SqlParameter = cmd.Parameters.AddWithValue(RFIDConstants.NtItemBaseRecFldItemBase, ItemBase)
 				conn.Open()
 				Using dr As SqlDataReader = cmd.ExecuteReader
@@ -294,7 +295,7 @@ Public Class CabineTRACKData
 					cmd.Parameters.Add(CabTrackFactory.GetUShortParam(ParamNameCode3, tagObs.Code3, chkForgiving:=True))
 					cmd.Parameters.Add(CabTrackFactory.GetUShortParam(ParamNameCode4, tagObs.Code4, chkForgiving:=True))
 
-					Dim astCodeFlags As SqlParameter = cmd.Parameters.Add(CabTrackFactory.GetStructuredParam(ParamNameAwcCodeFlags, Nothing))
+					Dim astCodeFlags As SqlParameter = cmd.Parameters.Add(CabTrackFactory.GetStructuredParam(ParamNameAwcCodeFlags, tagObs.SubCodes))
 
 					' This text is built only as a diagnostic message. It is never sent back to
 					' the station.
@@ -340,6 +341,7 @@ Public Class CabineTRACKData
 		Try
 			Using conn As New SqlClient.SqlConnection(ConfigHelper.GetDefaultConnectionString())
 				Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(ProcNameAllocateDuplicateTag, conn)
+					cmd.CommandType = CommandType.StoredProcedure
 					cmd.Parameters.Add(GetSmallIntParam(ParamNameEnvironmentID, GetUShort(tag.EnvironmentId)))
 					cmd.Parameters.Add(GetSmallIntParam(ParamNamePollingProfileID, GetUShort(tag.PollId)))
 					cmd.Parameters.Add(GetIntParam(ParamNameTagAFI, GetInt(tag.AFI)))
@@ -460,6 +462,7 @@ Public Class CabineTRACKData
 				' then reused for column names.
 				If TryOpenConnection(conn, strCommandText) = True Then
 					Using cmd = New SqlClient.SqlCommand(ProcNameGlazePalletGet, conn)
+						cmd.CommandType = CommandType.StoredProcedure
 						cmd.Parameters.Add(ParamPalletID, SqlDbType.NVarChar).Value = PalletID
 
 						Using dr As SqlClient.SqlDataReader = cmd.ExecuteReader
@@ -558,6 +561,7 @@ Public Class CabineTRACKData
 		Try
 			Using conn As SqlConnection = New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 				Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(ProcNameFindAllAwcCodeFlags, conn)
+					cmd.CommandType = CommandType.StoredProcedure
 					cmd.Parameters.AddWithValue(ParamNameTagUniqueId, CLng(TagUniqueId))
 					conn.Open()
 					' A NULL result cannot convert to Integer. It throws, and the Catch returns 0.
@@ -583,12 +587,14 @@ Public Class CabineTRACKData
 
 		Using cnn As SqlConnection = New SqlClient.SqlConnection(ConfigHelper.GetDefaultConnectionString)
 			Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(ProcNameGetStationConfigFromStationNameOrFqdn, cnn)
+				cmd.CommandType = CommandType.StoredProcedure
 				cmd.Parameters.Add(ParamNameRFIDHostStationData, SqlDbType.NVarChar, ParamSizeStationName).Value = stationIdentifier
 				cnn.Open()
 				Using dr As SqlClient.SqlDataReader = cmd.ExecuteReader
 					If dr.Read Then
 						scfRetVal = New StationConfig With {
 						.Name = GetString(dr.Item(CustomConstants.NtStationConfigFldName)),
+						.StationIpAddress = GetString(dr.Item(CustomConstants.NtStationConfigFldIPAddress), chkForgiving:=True),
 						.Description = GetString(dr.Item(CustomConstants.NtStationConfigFldDescription)),
 						.LocationId = GetUInt(dr.Item(CustomConstants.NtStationConfigFldLocationID)),
 						.StationId = GetUInt(dr.Item(CustomConstants.NtStationConfigFldStationID)),

@@ -71,6 +71,10 @@ Public Class DBManager
                 s.AlarmNotificationsActive = GetSqlBoolean(oDr, "AlarmNotificationsActive")
                 s.DoNotMonitorAfterHours = GetSqlBoolean(oDr, "DoNotMonitorAfterHours")
                 s.GroupName = StringG.Trim(GetSqlString(oDr, "GroupName"))
+                ' The station is known by its address; the alias and id go with it to the console.
+                s.ClientAcct = StringG.Trim(GetSqlString(oDr, "IPAddress"))
+                s.StationAlias = StringG.Trim(GetSqlString(oDr, "StationAlias"))
+                s.StationId = CUInt(GetSqlInt32(oDr, "StationID"))
 
                 s.TagActivityMin = GetSqlInt32(oDr, "TagActivityMin")
                 s.TagActivityMax = GetSqlInt32(oDr, "TagActivityMax")

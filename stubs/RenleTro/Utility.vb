@@ -62,11 +62,18 @@ Namespace RenleTro
         End Function
 
         ''' <summary>
-        ''' Nothing goes as NULL; with NullIfEmpty an empty string does too.
+        ''' Nothing goes as NULL; with NullIfEmpty an empty string does too. Unsigned numbers go as the
+        ''' next wider signed type, which SQL Server has (a 64-bit one keeps its bits).
         ''' </summary>
         Public Function GetSqlParameter(Cmd As SqlCommand, Name As String, Value As Object, Optional NullIfEmpty As Boolean = True) As SqlParameter
             If Value Is Nothing OrElse (NullIfEmpty AndAlso TypeOf Value Is String AndAlso CStr(Value).Length = 0) Then
                 Value = DBNull.Value
+            ElseIf TypeOf Value Is ULong Then
+                Value = BitConverter.ToInt64(BitConverter.GetBytes(CULng(Value)), 0)
+            ElseIf TypeOf Value Is UInteger Then
+                Value = CLng(CUInt(Value))
+            ElseIf TypeOf Value Is UShort Then
+                Value = CInt(CUShort(Value))
             End If
             Return New SqlParameter(If(Name.StartsWith("@"), Name, "@" & Name), Value)
         End Function
