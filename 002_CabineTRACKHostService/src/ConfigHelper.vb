@@ -32,10 +32,12 @@ Public NotInheritable Class ConfigHelper
     End Function
 
     ''' <summary>
-    ''' With integrated security the user and password are left out.
+    ''' With integrated security the user and password are left out. The service uses no ambient
+    ''' transactions, and Mono's WCF leaves one behind on threads it opens channels on, so connections
+    ''' do not enlist.
     ''' </summary>
     Private Shared Function BuildConnectionString(DataSource As String, InitialCatalog As String, IntegratedSecurity As Boolean, User As String, Password As String) As String
-        Dim Builder As New SqlConnectionStringBuilder With {.DataSource = DataSource, .InitialCatalog = InitialCatalog, .IntegratedSecurity = IntegratedSecurity}
+        Dim Builder As New SqlConnectionStringBuilder With {.DataSource = DataSource, .InitialCatalog = InitialCatalog, .IntegratedSecurity = IntegratedSecurity, .Enlist = False}
         If Not IntegratedSecurity Then
             Builder.UserID = User
             Builder.Password = Password

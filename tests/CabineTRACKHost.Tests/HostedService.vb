@@ -6,19 +6,12 @@ Imports CabineTRACK_Host_Service
 Public Class HostedService
     Inherits SvcMain
 
-    ''' <summary>
-    ''' Mono's ServiceHost.Open and Close leave an ambient transaction on the calling thread; the service
-    ''' host calls OnStart and OnStop on a thread that does no database work, but this test thread goes on
-    ''' to, so it drops that transaction.
-    ''' </summary>
     Public Sub Start()
         OnStart(New String() {})
-        System.Transactions.Transaction.Current = Nothing
     End Sub
 
     Public Sub Halt()
         OnStop()
-        System.Transactions.Transaction.Current = Nothing
     End Sub
 
     ''' <summary>Starts the service, runs the test's body, and stops the service whatever happens.</summary>

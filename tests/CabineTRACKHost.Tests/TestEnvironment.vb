@@ -38,7 +38,7 @@ Public Module TestEnvironment
 
     ''' <summary>Runs SQL on a catalog of the stand-in; gives row 1 column 1.</summary>
     Public Function Sql(Catalog As String, Text As String, ParamArray Values() As Object) As Object
-        Using Conn As New SqlConnection("Data Source=127.0.0.1,14330;User ID=test;Password=test;Initial Catalog=" & Catalog),
+        Using Conn As New SqlConnection("Data Source=127.0.0.1,14330;User ID=test;Password=test;Enlist=False;Initial Catalog=" & Catalog),
               Cmd As New SqlCommand(Text, Conn)
             For i As Integer = 0 To Values.Length - 1
                 Cmd.Parameters.AddWithValue("@p" & i, Values(i))
