@@ -31,6 +31,11 @@ Public Class StationConfig
         End Set
     End Property
 
+    ''' <summary>The station's name: its key, as the console's grid keeps it.</summary>
+    Public Overrides Function ToString() As String
+        Return Name
+    End Function
+
     ''' <summary>
     ''' Copies every setting of Src into Dst; True when any of them differed.
     ''' </summary>
@@ -134,6 +139,20 @@ Public Class StationInfo
     Public Sub New(StnConfig As StationConfig)
         Me.StnConfig = StnConfig
     End Sub
+
+    ''' <summary>The station's key: its configuration's text.</summary>
+    Public ReadOnly Property StnID As String
+        Get
+            Return StnConfig.ToString()
+        End Get
+    End Property
+
+    ''' <summary>True while the station is linked (on-line).</summary>
+    Public ReadOnly Property StnEnabled As Boolean
+        Get
+            Return StnStatus IsNot Nothing AndAlso StnStatus.IsOnLine
+        End Get
+    End Property
 
     ''' <summary>Notes that the station was heard from.</summary>
     Public Sub SetAccessFlag(Source As String)

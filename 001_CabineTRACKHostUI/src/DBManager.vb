@@ -17,11 +17,11 @@ Public Class DBManager
     ''' </summary>
     Private Shared _instance As New DBManager()
     Protected Sub New()
-        mDBConnStr = Encryptor.Decrypt(My.Settings.DBConnString)
+        mDBConnStr = Library.Security.Encryption.DecryptString(My.Settings.DBConnString)
         ' Only a non-empty decrypted string counts as configured. The flag is passed to AddParam
         ' for the alias and group name parameters.
         mDBConfigured = Not String.IsNullOrEmpty(mDBConnStr)
-        mLogDir = System.IO.Path.Combine(HostConfig.BaseFileDir, My.Resources.UIStrings.LogDirectoryName)
+        mLogDir = System.IO.Path.Combine(Global.App.Holders.SettingsFileLocator.GetSettingsFilePath(), My.Resources.UIStrings.LogDirectoryName)
     End Sub
 
     Public Shared Function GetInstance() As DBManager

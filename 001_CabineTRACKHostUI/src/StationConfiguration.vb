@@ -13,10 +13,11 @@ Public Class StationConfiguration
     Private Const DefaultSettingsUpgraded As Boolean = False
     Private Const DefaultStationViewOrder As String = ""
     ''' <summary>
-    ''' ReadOnly rather than Const because a Rectangle structure cannot be a constant. The default
-    ''' window is at left 20 and top 24, and is 28 wide and 32 high.
+    ''' ReadOnly rather than Const because a Rectangle structure cannot be a constant. The default is
+    ''' empty: no bounds saved yet, so the window keeps its designer bounds.
     ''' </summary>
-    Private ReadOnly DefaultBounds As Rectangle = New Rectangle(20, 24, 28, 32)
+    Private ReadOnly DefaultBounds As Rectangle = Rectangle.Empty
+    Private Const DefaultSavedSplitterDistance As Integer = 480
     Private Const DefaultWindowState As FormWindowState = FormWindowState.Normal
     Private Const DefaultKeepWindowOnTop As Boolean = False
     Private Const DefaultMinimizeToSysTray As Boolean = False
@@ -49,6 +50,12 @@ Public Class StationConfiguration
 
     Public Property WindowState As FormWindowState
 
+    Public Property SavedSplitterDistance As Integer
+
+    Public Property SpecifyStationsListSize As Size
+
+    Public Property RememberAlarmPauseState As Boolean
+
     Public Property KeepWindowOnTop As Boolean
 
     Public Property MinimizeToSysTray As Boolean
@@ -67,6 +74,10 @@ Public Class StationConfiguration
 
     Public Property SQLPassword As String
 
+    Public Property BrokerUsername As String
+
+    Public Property BrokerPassword As String
+
     ''' <summary>
     ''' This only resets the values in memory and does not save them.
     ''' </summary>
@@ -77,6 +88,7 @@ Public Class StationConfiguration
         Bounds = DefaultBounds
 
         WindowState = DefaultWindowState
+        SavedSplitterDistance = DefaultSavedSplitterDistance
 
         KeepWindowOnTop = DefaultKeepWindowOnTop
 

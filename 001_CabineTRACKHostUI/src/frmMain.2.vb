@@ -2,10 +2,10 @@ Imports App.Holders
 Imports CabineTRACKHostLibrary
 Imports NorthernApex.InterProcessCommunication
 Imports NorthernApex.InterProcessCommunication.Messages
-Imports NorthernApex.Logger
-Imports NorthernApex.Threading
+Imports RenleTro.Logger
+Imports RenleTro.Threading
 Imports NorthernApex.UI
-Imports NorthernApex.Utility
+Imports RenleTro.Utility
 Imports System.ServiceProcess
 
 Namespace CabineTRACK_Host_UI
@@ -64,9 +64,9 @@ Partial Public Class frmMain
 
         Logger.Log(LogLevel.Detail, "Entering function", New With {.CalledFromFunctionName = NameOf(InitializeServices)})
 
-        _databaseManager = DBManager.getDatabaseManager
+        _databaseManager = DBManager.GetInstance()
 
-        _databaseManager.updateDatabaseControl(SettingsFileLocator.BuildConnectionString(), 0)
+        _databaseManager.TestConnection(SettingsFileLocator.BuildConnectionString(), 0)
 
         ApplyUiStatus(tsslDatabase, "", _databaseManager.IsConnected)
         ' Both services show as not running until their monitors report a status change.
@@ -110,7 +110,7 @@ Partial Public Class frmMain
         Logger.Log(LogLevel.Detail, "", New With {.CalledFromFunctionName = NameOf(ShutdownServices)})
 
         If _databaseManager IsNot Nothing Then
-            _databaseManager.Close()
+            _databaseManager.Dispose()
         End If
 
         ThreadManager.StopAll(2000, _coreUiControl, _coreMonitorControl, _hostServiceMonitor, _monitorServiceMonitor)

@@ -185,7 +185,7 @@ Partial Public Class frmMain
     Private Sub LoadRowsFromConfig()
         ' Lock configuration changes
         Me.ConfigurationIsBeingModifiedLock()
-        Dim stationOrder As String = App.Configuration.StationsOrder
+        Dim stationOrder As String = App.Configuration.StationViewOrder
         Dim separators(0) As Char
         separators(0) = ";"c
         ' Splits on ";" and drops empty entries, so "A;;B;" gives A and B. An empty order string

@@ -1,6 +1,6 @@
 Imports System.ServiceProcess
 Imports CabineTRACKHostLibrary
-Imports NorthernApex.Utility
+Imports RenleTro.Utility
 Imports Westwind.Utilities.Configuration
 
 Namespace CabineTRACK_Host_UI
@@ -53,40 +53,42 @@ Partial Public Class frmMain
         ' When maximized or minimized, Bounds is not the normal size, so RestoreBounds is saved
         ' instead.
         If Me.WindowState = FormWindowState.Normal Then
-            App.Configuration.RememberBounds = Me.Bounds
+            App.Configuration.Bounds = Me.Bounds
         Else
-            App.Configuration.RememberBounds = Me.RestoreBounds
+            App.Configuration.Bounds = Me.RestoreBounds
         End If
-        App.Configuration.RememberWindowState = Me.WindowState
+        App.Configuration.WindowState = Me.WindowState
         App.Configuration.SavedSplitterDistance = Me.SplitContainer1.SplitterDistance
         App.Configuration.SpecifyStationsListSize = Me.FrameStationsList.Size
         Dim test As Boolean = App.Configuration.RememberAlarmPauseState
     End Sub
 
     Protected Sub RestoreWindowState()
-        Dim rect As Drawing.Rectangle = App.Configuration.RememberBounds
+        Dim rect As Drawing.Rectangle = App.Configuration.Bounds
         ' An empty rectangle means no bounds were saved yet, so the designer bounds are kept.
         If Not rect.IsEmpty Then
-            Me.Bounds = App.Configuration.RememberBounds
+            Me.Bounds = App.Configuration.Bounds
         End If
         ' State is applied after bounds, so restoring from maximized returns to the saved normal
         ' bounds.
-        Me.WindowState = App.Configuration.RememberWindowState
+        Me.WindowState = App.Configuration.WindowState
         Me.SplitContainer1.SplitterDistance = App.Configuration.SavedSplitterDistance
         Me.FrameStationsList.Size = App.Configuration.SpecifyStationsListSize
     End Sub
 
-    Private Shared Sub SetCellColors(ByVal cell As DataGridViewCell, ByVal value As String, ByVal backColor As Color, ByVal foreColor As Color)
+    Private Shared Sub SetCellColors(ByVal cell As DataGridViewCell, ByVal value As String, ByVal foreColor As Color, ByVal backColor As Color)
         cell.Value = value
         cell.Style.BackColor = backColor
         cell.Style.ForeColor = foreColor
+        ' Mono repaints a cell when its value changes, not its style.
+        cell.DataGridView?.InvalidateCell(cell)
     End Sub
 
     ''' <summary>
-    ''' Same as the overload above, plus a cell tooltip.
+    ''' The overload above, with the back colour first, plus a cell tooltip.
     ''' </summary>
     Private Shared Sub SetCellColors(ByVal cell As DataGridViewCell, ByVal value As String, ByVal backColor As Color, ByVal foreColor As Color, ByVal tooltip As String)
-        SetCellColors(cell, value, backColor, foreColor)
+        SetCellColors(cell, value, foreColor, backColor)
         cell.ToolTipText = tooltip
     End Sub
 
@@ -98,13 +100,13 @@ Partial Public Class frmMain
             Return
         End If
         Select Case serviceName
-            Case "CabineTRACKHostUI"
+            Case "CabineTRACKHost"
                 ' Reads the monitor's current Status instead of the status argument, so a queued
                 ' call acts on the latest state.
                 If _hostServiceMonitor.Status = ServiceControllerStatus.Running Then
-                    _coreUiControl = New CoreUIControl(App.Configuration.UiEndpoint)
+                    _coreUiControl = New CoreUIControl(App.Configuration.CoreEndpointName)
                     AddHandler _coreUiControl.ConnectionStatusChanged, AddressOf OnUiConnectionStatusChanged
-                    AddHandler StationChanged, AddressOf OnStationEvent
+                    AddHandler _coreUiControl.StationChanged, AddressOf OnStationEvent
                     ' Handlers are attached before Connect so the first connection status change
                     ' is not missed.
                     _coreUiControl.Connect()
@@ -114,20 +116,20 @@ Partial Public Class frmMain
                 ' here.
                 If _coreUiControl IsNot Nothing Then
                     RemoveHandler _coreUiControl.ConnectionStatusChanged, AddressOf OnUiConnectionStatusChanged
-                    RemoveHandler StationChanged, AddressOf OnStationEvent
+                    RemoveHandler _coreUiControl.StationChanged, AddressOf OnStationEvent
                 End If
                 ApplyMonitorStatus(Me.tslUI, "UI", False)
             Case "CabineTRACKHostMonitor"
                 If _monitorServiceMonitor.Status = ServiceControllerStatus.Running Then
-                    _coreMonitorControl = New CoreMonitorControl(App.Configuration.MonitorEndpoint)
+                    _coreMonitorControl = New CoreMonitorControl(App.Configuration.CoreMonitorEndpointName)
                     AddHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
-                    AddHandler StationAlarm, AddressOf OnStationAlarm
+                    AddHandler _coreMonitorControl.StationAlarm, AddressOf OnStationAlarm
                     _coreMonitorControl.Connect()
                     Return
                 End If
                 If _coreMonitorControl IsNot Nothing Then
                     RemoveHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
-                    RemoveHandler StationAlarm, AddressOf OnStationAlarm
+                    RemoveHandler _coreMonitorControl.StationAlarm, AddressOf OnStationAlarm
                 End If
                 ApplyMonitorStatus(Me.tslMisc, "Monitor", False)
         End Select

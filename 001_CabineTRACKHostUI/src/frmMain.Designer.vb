@@ -1,6 +1,142 @@
 Namespace CabineTRACK_Host_UI
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
+
+    Public Sub New()
+        InitializeComponent()
+        _minToSysTrayManager = New NorthernApex.MinToSysTrayMgr(Me)
+    End Sub
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso _components IsNot Nothing Then
+            _components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private _components As System.ComponentModel.IContainer
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents lblAgentStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblInstances As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblCustomers As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents UcPropLink1 As NorthernApex.ucPropLink
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ManageFundsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ServiceSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DatabaseConnectionsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CustomisationsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportCustomerDataToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OpenLogsFolderToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CustomerManagementToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewLicensesInDatabaseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents activeInstancesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OnlineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OfflineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DueForUpdateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreateUpgradeScriptToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewTaskQueueToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PushToAllOnlineLicensesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ImportInstancesFromDatabaseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PushCustomerDataUpdateTasksToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PushInstanceUpdateTasksToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ChangePasswordToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InstancesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewInstanceDetailsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RunSQLToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SendInstanceRestartToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AttachAnotherInstanceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UpdateInstanceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InstanceToolStripComboBox1 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VersionInformationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowChangeLogToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CheckForUpdatesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OnlineToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OfflineToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AllToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DueForUpdateToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TabControl1 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage1 As System.Windows.Forms.TabPage
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents DataGrid_Instances As System.Windows.Forms.DataGridView
+    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents cmdRestoreLicenseFile As NorthernApex.ucXPButton
+    Friend WithEvents ucXPButton7 As NorthernApex.ucXPButton
+    Friend WithEvents cmdInstanceDetails As NorthernApex.ucXPButton
+    Friend WithEvents cmdRefreshInstances As NorthernApex.ucXPButton
+    Friend WithEvents cmdClick As NorthernApex.ucXPButton
+    Friend WithEvents TabPage2 As System.Windows.Forms.TabPage
+    Friend WithEvents TableLayoutPanel2 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents CustomerGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents ColCustID As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colBusinessName As System.Windows.Forms.DataGridViewLinkColumn
+    Friend WithEvents ColtrueName As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColAddressLine1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColAddressLine2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColPostCode As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColPhoneNumber As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColEmailAddress As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColDeveloper As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColSystemFileLocation As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColDataFileLocation As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColNotes As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColSummary As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column3 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column4 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column5 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColbReduced As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents ColdtReduced As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ucXPButton8 As NorthernApex.ucXPButton
+    Friend WithEvents cmdDelActivation As NorthernApex.ucXPButton
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents LogFileListbox As System.Windows.Forms.ListBox
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents JobGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents ColInstanceID As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColJobType As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColSql As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColBatchData As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ColPositiveUpdate As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents JobGridContextMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents PushTaskToSelectedInstancesOnlyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents cmdUnfinishedTasksOnly As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdAddJob As NorthernApex.ucXPButton
+    Friend WithEvents cmdRefreshJobs As NorthernApex.ucXPButton
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents EnterpriseGrid As System.Windows.Forms.DataGridView
+    Friend WithEvents gColEnterpriseID As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents gColAvailableInstances As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents gColProduct As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents gColEndDate As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents gColValid As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents gColLastUpdated As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents gColNotes As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents addEnterprise As NorthernApex.ucXPButton
+    Friend WithEvents UcXPButton3 As NorthernApex.ucXPButton
+    Friend WithEvents HTMLStatusDisplay1 As NorthernApex.ucHTMLStatusDisplay
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents lblServiceStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents lblInstanceStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents FrameStationsList As System.Windows.Forms.GroupBox
+    Friend WithEvents colAlias As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents colConfig As System.Windows.Forms.DataGridViewTextBoxColumn
+    'Other names of the station grid and of the status labels.
+    Friend dgvStations, dgvGlobalLinkageStationsList, dgvAlarms As System.Windows.Forms.DataGridView
+    Friend tsslDatabase, tsslCoreService, tslUI, tsslMonitorService, tslMisc As System.Windows.Forms.ToolStripStatusLabel
 
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
@@ -118,6 +254,54 @@ Partial Class frmMain
         Me.Timer1 = New System.Windows.Forms.Timer(Me._components)
         Me.lblServiceStatus = New System.Windows.Forms.ToolStripStatusLabel()
         Me.lblInstanceStatus = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.MenuBar = New System.Windows.Forms.MenuStrip()
+        Me.mnuFile = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuFileExit = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuTools = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuToolsEditStations = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuToolsOptions = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripSeparator()
+        Me.ForceDatabaseUpdateToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.SetLogLevelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuHelp = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuHelpAbout = New System.Windows.Forms.ToolStripMenuItem()
+        Me.StatusBar = New System.Windows.Forms.StatusStrip()
+        Me.tsslDatabaseStatus2 = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.tsslDatabaseStatus = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.tsslHostServiceStatus = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.tsslMonitorServiceStatus = New System.Windows.Forms.ToolStripStatusLabel()
+        Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
+        Me.FrameStationsList = New System.Windows.Forms.GroupBox()
+        Me.dgvStationStatus = New System.Windows.Forms.DataGridView()
+        Me.colName = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colAlias = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colDescription = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colIPStatus = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colState = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colStatus = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colAlarm = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colReader = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.colConfig = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.pnlStationStatus = New System.Windows.Forms.Panel()
+        Me.chkKeepWindowOnTop = New System.Windows.Forms.CheckBox()
+        Me.chkMinimizeToSysTray = New System.Windows.Forms.CheckBox()
+        Me.dgvStations = Me.dgvStationStatus
+        Me.dgvGlobalLinkageStationsList = Me.dgvStationStatus
+        Me.dgvAlarms = Me.dgvStationStatus
+        Me.tsslDatabase = Me.tsslDatabaseStatus
+        Me.tsslCoreService = Me.tsslHostServiceStatus
+        Me.tslUI = Me.tsslHostServiceStatus
+        Me.tsslMonitorService = Me.tsslMonitorServiceStatus
+        Me.tslMisc = Me.tsslMonitorServiceStatus
+        Me.MenuBar.SuspendLayout()
+        Me.StatusBar.SuspendLayout()
+        CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SplitContainer1.Panel1.SuspendLayout()
+        Me.SplitContainer1.Panel2.SuspendLayout()
+        Me.SplitContainer1.SuspendLayout()
+        Me.FrameStationsList.SuspendLayout()
+        CType(Me.dgvStationStatus, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.pnlStationStatus.SuspendLayout()
         Me.StatusStrip1.SuspendLayout()
         Me.MenuStrip1.SuspendLayout()
         Me.TabControl1.SuspendLayout()
@@ -988,6 +1172,78 @@ Partial Class frmMain
         Me.lblInstanceStatus.Name = "lblInstanceStatus"
         Me.lblInstanceStatus.Size = New System.Drawing.Size(280, 23)
         '
+        'MenuBar
+        '
+        Me.MenuBar.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuTools, Me.mnuHelp})
+        Me.MenuBar.Name = "MenuBar"
+        Me.MenuBar.Size = New System.Drawing.Size(1587, 38)
+        Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFileExit})
+        Me.mnuFile.Text = "&File"
+        Me.mnuFileExit.Text = "E&xit"
+        Me.mnuTools.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuToolsEditStations, Me.mnuToolsOptions, Me.ToolStripMenuItem1, Me.ForceDatabaseUpdateToolStripMenuItem, Me.SetLogLevelToolStripMenuItem})
+        Me.mnuTools.Text = "&Tools"
+        Me.mnuToolsEditStations.Text = "&Edit Stations..."
+        Me.mnuToolsOptions.Text = "&Options..."
+        Me.ForceDatabaseUpdateToolStripMenuItem.Text = "Force Database Update"
+        Me.SetLogLevelToolStripMenuItem.Text = "Set Log Level"
+        Me.mnuHelp.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuHelpAbout})
+        Me.mnuHelp.Text = "&Help"
+        Me.mnuHelpAbout.Text = "&About..."
+        '
+        'StatusBar
+        '
+        Me.StatusBar.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsslDatabaseStatus2, Me.tsslDatabaseStatus, Me.tsslHostServiceStatus, Me.tsslMonitorServiceStatus})
+        Me.StatusBar.Name = "StatusBar"
+        Me.tsslDatabaseStatus2.Text = "Database"
+        '
+        'SplitContainer1
+        '
+        Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SplitContainer1.FixedPanel = System.Windows.Forms.FixedPanel.Panel2
+        Me.SplitContainer1.Orientation = System.Windows.Forms.Orientation.Horizontal
+        Me.SplitContainer1.Panel1.Controls.Add(Me.FrameStationsList)
+        Me.SplitContainer1.Panel2.Controls.Add(Me.pnlStationStatus)
+        Me.SplitContainer1.Size = New System.Drawing.Size(1587, 936)
+        Me.SplitContainer1.SplitterDistance = 800
+        '
+        'FrameStationsList
+        '
+        Me.FrameStationsList.Controls.Add(Me.dgvStationStatus)
+        Me.FrameStationsList.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.FrameStationsList.Text = "Stations"
+        '
+        'dgvStationStatus
+        '
+        Me.dgvStationStatus.AllowUserToAddRows = False
+        Me.dgvStationStatus.AllowUserToDeleteRows = False
+        Me.dgvStationStatus.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.Fill
+        Me.dgvStationStatus.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.colName, Me.colAlias, Me.colDescription, Me.colIPStatus, Me.colState, Me.colStatus, Me.colAlarm, Me.colReader, Me.colConfig})
+        Me.dgvStationStatus.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.dgvStationStatus.ReadOnly = True
+        Me.dgvStationStatus.RowHeadersVisible = False
+        Me.colName.HeaderText = "Name"
+        Me.colAlias.HeaderText = "Alias"
+        Me.colDescription.FillWeight = 200.0!
+        Me.colDescription.HeaderText = "Description"
+        Me.colIPStatus.HeaderText = "On-line"
+        Me.colState.HeaderText = "Enabled"
+        Me.colStatus.HeaderText = "Running"
+        Me.colAlarm.HeaderText = "Alarm"
+        Me.colReader.HeaderText = "Reader"
+        Me.colConfig.Visible = False
+        '
+        'pnlStationStatus
+        '
+        Me.pnlStationStatus.Controls.Add(Me.chkKeepWindowOnTop)
+        Me.pnlStationStatus.Controls.Add(Me.chkMinimizeToSysTray)
+        Me.pnlStationStatus.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.chkKeepWindowOnTop.AutoSize = True
+        Me.chkKeepWindowOnTop.Location = New System.Drawing.Point(12, 12)
+        Me.chkKeepWindowOnTop.Text = "Keep window on top"
+        Me.chkMinimizeToSysTray.AutoSize = True
+        Me.chkMinimizeToSysTray.Location = New System.Drawing.Point(12, 52)
+        Me.chkMinimizeToSysTray.Text = "Minimize to system tray"
+        '
         'frmMain
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(10.0!, 22.0!)
@@ -996,6 +1252,14 @@ Partial Class frmMain
         Me.Controls.Add(Me.TabControl1)
         Me.Controls.Add(Me.MenuStrip1)
         Me.Controls.Add(Me.StatusStrip1)
+        Me.Controls.Add(Me.SplitContainer1)
+        Me.Controls.Add(Me.MenuBar)
+        Me.Controls.Add(Me.StatusBar)
+        Me.MainMenuStrip = Me.MenuBar
+        'The controls of the earlier layout stay built but are not shown.
+        Me.TabControl1.Visible = False
+        Me.MenuStrip1.Visible = False
+        Me.StatusStrip1.Visible = False
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Name = "frmMain"
         Me.Text = "CabineTRACK Host Service Configuration"
@@ -1017,6 +1281,18 @@ Partial Class frmMain
         Me.JobGridContextMenu.ResumeLayout(False)
         Me.TabPage5.ResumeLayout(False)
         CType(Me.EnterpriseGrid, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.MenuBar.ResumeLayout(False)
+        Me.MenuBar.PerformLayout()
+        Me.StatusBar.ResumeLayout(False)
+        Me.StatusBar.PerformLayout()
+        Me.SplitContainer1.Panel1.ResumeLayout(False)
+        Me.SplitContainer1.Panel2.ResumeLayout(False)
+        CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.SplitContainer1.ResumeLayout(False)
+        Me.FrameStationsList.ResumeLayout(False)
+        CType(Me.dgvStationStatus, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.pnlStationStatus.ResumeLayout(False)
+        Me.pnlStationStatus.PerformLayout()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

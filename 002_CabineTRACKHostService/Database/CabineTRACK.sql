@@ -198,7 +198,7 @@ GO
 CREATE PROCEDURE spGetUnpostedTagObservations @NumTransactions INT
 AS
 BEGIN
-    SELECT TOP (@NumTransactions) RecordId, Timestamp, TagId, StationName, ReaderId, Antenna, Location, UserId,
+    SELECT TOP (@NumTransactions) RecordId, Timestamp, ObsType, TagId, StationName, ReaderId, Antenna, Location, UserId,
            LocationCode, DefectCode, Comment, GroupId, ProviderBasedScrap, Code3, Code4
     FROM TagObservations WHERE PostedTime IS NULL ORDER BY RecordId;
 END
@@ -227,7 +227,7 @@ BEGIN
     INSERT INTO TagObservations (Timestamp, ObsType, TagId, TagUniqueId, TagUniqueIdStart, TagUniqueIdLen, TagUniqueIdDigits,
         StationName, ReaderId, Antenna, SubscriptionID, Location, UserId, LocationCode, DefectCode, Comment,
         ProviderBasedScrap, GroupId, Code3, Code4, SproutNonSprout)
-    VALUES (@Timestamp, 1, @TagId, CAST(@TagUniqueId AS BIGINT), @TagUniqueIdStart, @TagUniqueIdLen, @TagUniqueId,
+    VALUES (@Timestamp, NULL, @TagId, CAST(@TagUniqueId AS BIGINT), @TagUniqueIdStart, @TagUniqueIdLen, @TagUniqueId,
         @StationName, @ReaderId, @Antenna, @SubscriptionID, @Location, @UserId, @LocationCode, @DefectCode, @Comment,
         ISNULL(@ProviderBasedScrap, 0), @GroupId, @Code3, @Code4, @SproutNonSprout);
     WITH Codes (Item, Rest) AS (

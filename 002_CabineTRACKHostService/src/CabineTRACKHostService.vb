@@ -87,6 +87,9 @@ Public Class CabineTRACKHostService
                     Logger.Log(LogLevel.Debug, String.Format("Failed to send message to client, likely means client is offline or has crashed. Removing client from subscription list. {0}, {1}", ex.Message, ex.InnerException))
                     ' We failed to contact the client, so mark it for removal
                     lostClients.Add(callback)
+                Catch ex As ObjectDisposedException
+                    ' A client that went away, as Mono's channels report it.
+                    lostClients.Add(callback)
                 End Try
             Next
 
@@ -145,11 +148,23 @@ Public Class CabineTRACKHostService
         End SyncLock
     End Sub
 
+    ' The session of a client's callback channel; Nothing once the channel is gone.
+    Private Shared Function SessionOf(ByVal callback As ICabineTRACKHostServiceCallback) As String
+        Try
+            Return CType(callback, IContextChannel).SessionId
+        Catch ex As Exception
+            Return Nothing
+        End Try
+    End Function
+
     ' Removes a client from the subscription list.
     Private Shared Sub UnsubscribeClient(ByVal callback As ICabineTRACKHostServiceCallback)
         SyncLock callbacks
             Try
-                callbacks.Remove(callback)
+                ' By reference or session: callback proxies are not Equal, and each call of a
+                ' session may hand over another proxy for it (Mono's do both).
+                Dim Session As String = SessionOf(callback)
+                callbacks.RemoveAll(Function(c) c Is callback OrElse (Session IsNot Nothing AndAlso Session = SessionOf(c)))
             Catch ex As Exception
             End Try
         End SyncLock

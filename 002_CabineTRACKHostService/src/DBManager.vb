@@ -278,6 +278,8 @@ Public Class DBManager
                         Obs.RecordId = GetSqlInt64(oDr, FieldName)
                       Case "Timestamp"
                         Obs.Timestamp = GetSqlDate(oDr, FieldName)
+                      Case "ObsType"
+                        Obs.ObsType = CType(GetSqlInt16(oDr, FieldName), TagObservation.ObservationType)
                       Case "TagId"
                         Obs.TagId = GetSqlString(oDr, FieldName)
                       Case "StationName"

@@ -73,8 +73,8 @@ Public Class DBManager2
                 End If
             End If
 
-            ' When this check returns False, result stays False and the batch goes to the
-            ' backup file instead.
+            ' With a connection error, result stays False and the batch goes to the backup file
+            ' instead.
             If UseDB2() Then
                 result = (Me.ExecuteNonQuery(query) = nRecords)
             End If
@@ -111,7 +111,8 @@ Public Class DBManager2
             blLogError1 = True
         End If
 
-        Return blLogError1
+        ' The database is used while the connection has no error.
+        Return Not blLogError1
 
     End Function
 

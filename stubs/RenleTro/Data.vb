@@ -100,6 +100,45 @@ Namespace RenleTro.Data
             Return String_Sql(Text)
         End Function
 
+        Public Function GetConnection(ConnectionString As String) As SqlConnection
+            Return New SqlConnection(ConnectionString)
+        End Function
+
+        Public Function GetCommand(Sql As String, Conn As SqlConnection) As SqlCommand
+            Return New SqlCommand(Sql, Conn)
+        End Function
+
+        ''' <summary>Opens the connection; the outcome sets the connection state.</summary>
+        Public Sub OpenConnection(Conn As SqlConnection)
+            Try
+                Conn.Open()
+                SetState(Nothing)
+            Catch ex As Exception
+                SetState(ex)
+                Throw
+            End Try
+        End Sub
+
+        ''' <summary>A parameter; Nothing goes as NULL, and with NullIfEmpty an empty string does too.</summary>
+        Public Function AddParam(Name As String, Value As Object, Optional Direction As ParameterDirection = ParameterDirection.Input, Optional NullIfEmpty As Boolean = False) As SqlParameter
+            Dim Param As SqlParameter = GetSqlParameter(Nothing, Name, Value, NullIfEmpty)
+            Param.Direction = Direction
+            Return Param
+        End Function
+
+        Public Function AddParam(Cmd As SqlCommand, Name As String, Value As Object) As SqlParameter
+            Return Cmd.Parameters.Add(AddParam(Name, Value))
+        End Function
+
+        ''' <summary>The value, or DefaultValue where it is NULL.</summary>
+        Public Function CheckNull(Value As Object, DefaultValue As Object) As Object
+            Return If(Value Is Nothing OrElse IsDBNull(Value), DefaultValue, Value)
+        End Function
+
+        Public Sub LogError(Level As Logger.LogLevel, Message As String, Optional ex As Exception = Nothing)
+            Logger.Log(Level, "{0} {1}", Message, If(ex Is Nothing, "", Logger.FormatLogString(ex)))
+        End Sub
+
         Private Sub SetState(ex As Exception)
             mLastError = ex
             mDBExists = ex Is Nothing

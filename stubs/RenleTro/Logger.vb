@@ -12,6 +12,7 @@ Namespace RenleTro
             Trace = 0
             DEBUG_DETAILED_DIAGNOSTIC = 0
             Debug = 1
+            Detail = 1
             DEBUG_HIGH_LEVEL_DIAGNOSTIC = 1
             Verbose = 2
             Info = 3

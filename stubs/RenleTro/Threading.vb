@@ -45,6 +45,15 @@ Namespace RenleTro.Threading
             Return mThread.Join(Timeout)
         End Function
 
+        ''' <summary>
+        ''' Signals every given manager (Nothing is skipped), then waits for each; True when all ended.
+        ''' </summary>
+        Public Shared Function StopAll(Timeout As Integer, ParamArray Managers() As ThreadManager) As Boolean
+            Dim Live = Managers.Where(Function(m) m IsNot Nothing).ToList()
+            Live.ForEach(Sub(m) m.mThreadShutdownEvent.Set())
+            Return Live.Aggregate(True, Function(AllEnded, m) m.StopThread(Timeout) AndAlso AllEnded)
+        End Function
+
         Public Function [Stop](Timeout As Integer) As Boolean
             Return StopThread(Timeout)
         End Function

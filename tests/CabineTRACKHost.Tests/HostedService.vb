@@ -6,7 +6,12 @@ Imports CabineTRACK_Host_Service
 Public Class HostedService
     Inherits SvcMain
 
+    ''' <summary>
+    ''' A service starts once in its process; the station manager is a singleton that keeps its
+    ''' shutdown flag, so a start after a stop in this test process clears it first.
+    ''' </summary>
     Public Sub Start()
+        GetType(StationManager).GetField("mShutdownInProgress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(StationManager.GetInstance(), False)
         OnStart(New String() {})
     End Sub
 
@@ -33,10 +38,12 @@ Public Class Subscriber
 
     Public ReadOnly Changes As New List(Of String)
     Public ReadOnly Duplicates As New List(Of String)
+    Public ReadOnly Descriptions As New List(Of String)
 
     Public Sub StationChanged(EventType As StationEventType, StnInfo As StationInfo) Implements ICabineTRACKHostServiceCallback.StationChanged
         SyncLock Changes
-            Changes.Add(EventType.ToString() & " " & StnInfo.StnConfig.Name)
+            Changes.Add(Change(EventType, StnInfo.StnConfig.Name))
+            Descriptions.Add(StnInfo.StnConfig.Description)
         End SyncLock
     End Sub
 
@@ -45,6 +52,18 @@ Public Class Subscriber
             Duplicates.Add(TagObs.EpcString)
         End SyncLock
     End Sub
+
+    ''' <summary>The changes so far, taken while none is added.</summary>
+    Public Function Seen() As List(Of String)
+        SyncLock Changes
+            Return Changes.ToList()
+        End SyncLock
+    End Function
+
+    ''' <summary>How a change is kept: the event's number (its names have aliases) and the station.</summary>
+    Public Shared Function Change(EventType As StationEventType, Station As String) As String
+        Return CInt(EventType) & " " & Station
+    End Function
 
     ''' <summary>A channel to the service's console contract, calling back here.</summary>
     Public Function Connect() As ICabineTRACKHostService

@@ -52,7 +52,7 @@ Namespace App.Holders
         End Function
 
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.CabineTRACK_Host_UI.AppForm
+            Me.MainForm = Global.CabineTRACK_Host_UI.frmMain
         End Sub
 
         Protected Overrides Sub OnCreateSplashScreen()
@@ -77,22 +77,23 @@ Namespace App.Holders
                 My.Settings.Save()
             End If
 
-            ' Runs only while IsConfigured is false; if any read below throws, Save is not reached
+            ' Runs only while SettingsUpgraded is false; if any read below throws, Write is not reached
             ' and the flag is not persisted.
-            If Not CabineTRACK_Host_UI.App.Configuration.IsConfigured Then
-                CabineTRACK_Host_UI.App.Configuration.IsConfigured = True
-                CabineTRACK_Host_UI.App.Configuration.URL =
+            If Not CabineTRACK_Host_UI.App.Configuration.SettingsUpgraded Then
+                CabineTRACK_Host_UI.App.Configuration.SettingsUpgraded = True
+                CabineTRACK_Host_UI.App.Configuration.CoreEndpointName =
                     Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.Setting)
                 ' The stored database setting is an encrypted connection string; after decryption
                 ' the builder splits it into server, catalog and credentials.
                 Dim builder As New SqlConnectionStringBuilder(Library.Security.Encryption.DecryptString(
                                                                   Library.Interfaces.FileService.Instance.GetString(
                                                                       CloudWatchBase.DatabaseSetting)))
-                CabineTRACK_Host_UI.App.Configuration.DatabaseServer = builder.DataSource
-                CabineTRACK_Host_UI.App.Configuration.Database = builder.InitialCatalog
-                CabineTRACK_Host_UI.App.Configuration.DatabaseUsername = builder.UserID
-                CabineTRACK_Host_UI.App.Configuration.DatabasePassword = builder.Password
-                CabineTRACK_Host_UI.App.Configuration.BrokerAddress =
+                CabineTRACK_Host_UI.App.Configuration.SQLDataSource = builder.DataSource
+                CabineTRACK_Host_UI.App.Configuration.SQLIntegratedSecurity = builder.IntegratedSecurity
+                CabineTRACK_Host_UI.App.Configuration.SQLInitialCatalog = builder.InitialCatalog
+                CabineTRACK_Host_UI.App.Configuration.SQLUser = builder.UserID
+                CabineTRACK_Host_UI.App.Configuration.SQLPassword = builder.Password
+                CabineTRACK_Host_UI.App.Configuration.CoreMonitorEndpointName =
                     Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerSetting)
                 CabineTRACK_Host_UI.App.Configuration.BrokerUsername =
                     Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerUsernameSetting)
@@ -101,7 +102,7 @@ Namespace App.Holders
                     Library.Security.Encryption.DecryptString(
                         Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerPasswordSetting))
 
-                Dim saved As Boolean = CabineTRACK_Host_UI.App.Configuration.Save()
+                Dim saved As Boolean = CabineTRACK_Host_UI.App.Configuration.Write()
             End If
 
             Return MyBase.OnStartup(eventArgs)
