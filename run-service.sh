@@ -8,6 +8,7 @@ LOCK=${LOCK:-/tmp/CabineTRACKHost.lock}
 DATA=${DATA:-/var/tmp/CabineTRACK-sql}
 dotnet build 002_CabineTRACKHostService/src/CabineTRACKHostService.vbproj -nologo -v q
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q
+dotnet build stubs/Station/Station.vbproj -nologo -v q
 if ! (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then
   dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll 14330 "$DATA" 002_CabineTRACKHostService/Database \
     > /tmp/CabineTRACK-sql.log 2>&1 &
