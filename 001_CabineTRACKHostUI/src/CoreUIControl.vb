@@ -60,6 +60,16 @@ Public Class CoreUIControl
         Return mChannel.UpdateStationList()
     End Function
 
+    ''' <summary>Has the host service copy the snapshot tables now.</summary>
+    Public Sub ForceSnapshotRefresh()
+        mChannel.ForceSnapshotRefresh()
+    End Sub
+
+    ''' <summary>Sets the host service's log level; the service refuses a level outside Debug to Fatal.</summary>
+    Public Sub SetLogLevel(Level As Integer)
+        mChannel.SetLogLevel(Level)
+    End Sub
+
     Protected Overrides Sub ThreadMain()
         Do Until TryConnect()
             If mThreadShutdownEvent.WaitOne(RetryInterval) Then Return

@@ -129,6 +129,7 @@ Public Class DBManager
                 With newStn
                     .Name = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyCommonName), String.Empty)
                     .Description = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyDescription), String.Empty)
+                    .StationIpAddress = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyIPAddress), String.Empty)
                     .StationStatus = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyStationStatus), String.Empty)
                     .StationId = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyStationID), UInt32.MinValue)
                     .StationAlias = CheckNull(rdr.Item(My.Resources.UIStrings.Sql_StationSelAll_KeyStationAlias), String.Empty)
@@ -146,9 +147,9 @@ Public Class DBManager
     End Function
 
     Private Function GetStationParams(ByVal StnConfig As StationConfig) As SqlParameter()
-        ' Bound 10 means 11 slots, 0 through 10. Every slot must be filled below, or AddRange gets
+        ' Bound 11 means 12 slots, 0 through 11. Every slot must be filled below, or AddRange gets
         ' Nothing.
-        Dim params(10) As SqlParameter
+        Dim params(11) As SqlParameter
         params(0) = AddParam(My.Resources.UIStrings.ParamName_Station_Name, StnConfig.Name)
         params(1) = AddParam(My.Resources.UIStrings.ParamName_Station_Description, StnConfig.Description)
         params(2) = AddParam(My.Resources.UIStrings.ParamName_Station_Status, CType(StnConfig.StationStatus, String))
@@ -163,6 +164,7 @@ Public Class DBManager
         ' Converting to Integer rounds to the nearest even value. If the property holds a
         ' fraction, 2.5 is stored as 2 and 3.5 as 4.
         params(10) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityPeriod, CType(StnConfig.TagActivityTimePeriod, Integer))
+        params(11) = AddParam(My.Resources.UIStrings.ParamName_Station_IPAddress, StnConfig.StationIpAddress)
         Return params
     End Function
 

@@ -128,6 +128,7 @@ Public Class frmEditStation
         End If
 
         If (Util.IsNotNullOrEmpty(stnCfg.StationAlias)) Then
+            txtStationAliasName.Text = stnCfg.StationAlias
             pnlAliasName.Enabled = True
             cbEnableStationAlias.Checked = True
         Else

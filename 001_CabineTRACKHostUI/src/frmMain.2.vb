@@ -181,7 +181,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub ApplyAlarmState(row As DataGridViewRow, cnt As AlarmObservation)
-        ' Every alarm type except Cleared paints column 6 red on white. Cleared restores black on
+        ' Every alarm type except Cleared paints column 6 white on red. Cleared restores black on
         ' white.
         Select Case cnt.AlarmType
             Case AlarmObservation.ObservationType.Cleared

@@ -130,6 +130,9 @@ Partial Public Class frmMain
                 If _coreMonitorControl IsNot Nothing Then
                     RemoveHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
                     RemoveHandler _coreMonitorControl.StationAlarm, AddressOf OnStationAlarm
+                    ' Mono leaves a channel to a stopped service open, and a call on it waits out its
+                    ' timeout: the link is ended here, so an acknowledgement now fails at once.
+                    _coreMonitorControl.Stop(0)
                 End If
                 ApplyMonitorStatus(Me.tslMisc, "Monitor", False)
         End Select
@@ -144,8 +147,8 @@ Partial Public Class frmMain
         ' acknowledge.
         If e.ColumnIndex = 0 Then
             Dim observation As New AlarmObservation(Me.dgvAlarms.Item(0, e.RowIndex).Value.ToString(), "Operator", DateTime.Now)
-            ' The row changes only when the acknowledgement succeeds.
-            If _coreMonitorControl.AcknowledgeAlarm(observation) Then
+            ' The row changes only when the acknowledgement succeeds; with no monitor seen yet, none does.
+            If _coreMonitorControl?.AcknowledgeAlarm(observation) Then
                 ApplyAlarmState(Me.dgvAlarms.Rows(e.RowIndex), observation)
             End If
         End If

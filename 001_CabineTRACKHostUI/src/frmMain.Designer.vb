@@ -1221,6 +1221,7 @@ Partial Class frmMain
         Me.dgvStationStatus.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgvStationStatus.ReadOnly = True
         Me.dgvStationStatus.RowHeadersVisible = False
+        AddHandler Me.dgvAlarms.CellClick, AddressOf OnAlarmGridCellClick
         Me.colName.HeaderText = "Name"
         Me.colAlias.HeaderText = "Alias"
         Me.colDescription.FillWeight = 200.0!

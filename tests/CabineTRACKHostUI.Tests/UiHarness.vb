@@ -15,6 +15,7 @@ Public Module UiHarness
 
         Public ReadOnly Stations As New List(Of StationInfo)
         Public ReadOnly Subscribers As New List(Of ICabineTRACKHostServiceCallback)
+        Public LogLevel, StationListUpdates, SnapshotsForced As Integer
         Private ReadOnly mHost As ServiceHost
 
         Public Sub New(ParamArray Stations() As StationInfo)
@@ -35,6 +36,7 @@ Public Module UiHarness
         End Function
 
         Public Sub SetLogLevel(Level As Integer) Implements ICabineTRACKHostService.SetLogLevel
+            LogLevel = Level
         End Sub
 
         Public Sub Subscribe() Implements ICabineTRACKHostService.Subscribe
@@ -51,10 +53,12 @@ Public Module UiHarness
         End Function
 
         Public Function UpdateStationList() As Boolean Implements ICabineTRACKHostService.UpdateStationList
+            StationListUpdates += 1
             Return True
         End Function
 
         Public Sub ForceSnapshotRefresh() Implements ICabineTRACKHostService.ForceSnapshotRefresh
+            SnapshotsForced += 1
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose

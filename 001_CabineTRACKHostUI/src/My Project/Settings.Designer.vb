@@ -34,7 +34,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("hr42KXl6e6x9Hvwi54cJ/7JZlIygIXFk9z+4m9lepu/k+nLU9pjSpGISnqov7r3l8PLpiMvWGoNCODKCDsIKnFPDEZlxKd+xRAn9MJ6Van4S/rYPu4DuAlFuALHOzYQv6H72JUm5JFZ0Fe5RqKEXZ2c4SwpSehM8XEMHHDl8YD4=")>
+        <Global.System.Configuration.ApplicationScopedSetting(), Global.System.Configuration.DefaultSettingValue("hr42KXl6e6x9Hvwi54cJ/7JZlIygIXFk9z+4m9lepu/k+nLU9pjSpGISnqov7r3l8PLpiMvWGoNCODKCDsIKnFPDEZlxKd+xRAn9MJ6Van4S/rYPu4DuAlFuALHOzYQv6H72JUm5JFZ0Fe5RqKEXZ2c4SwpSehM8lwgf67Vt+/Fll1WPRWRhNg==")>
         Public ReadOnly Property DBConnString As String
             Get
                 Return CType(Me("DBConnString"), String)

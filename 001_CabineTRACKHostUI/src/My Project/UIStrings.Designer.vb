@@ -55,6 +55,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property Sql_StationSelAll_KeyIPAddress As String
+            Get
+                Return ResourceManager.GetString("Sql_StationSelAll_KeyIPAddress")
+            End Get
+        End Property
+
         Friend ReadOnly Property Sql_StationSelAll_KeyStationStatus As String
             Get
                 Return ResourceManager.GetString("Sql_StationSelAll_KeyStationStatus")
@@ -142,6 +148,12 @@ Namespace My.Resources
         Friend ReadOnly Property ParamName_Station_Description As String
             Get
                 Return ResourceManager.GetString("ParamName_Station_Description")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ParamName_Station_IPAddress As String
+            Get
+                Return ResourceManager.GetString("ParamName_Station_IPAddress")
             End Get
         End Property
 
