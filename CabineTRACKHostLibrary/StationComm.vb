@@ -122,7 +122,9 @@ Public Class StationController
         Fields.TryGetValue("ID", Kind)
         Select Case Kind
             Case "Comm_Status"
-                mComm.StatusPing()
+                ' The ping waits for the station's reply, which comes in on the thread that runs this
+                ' handler: it is sent from another.
+                System.Threading.ThreadPool.QueueUserWorkItem(Sub(State) Comm.StatusPing())
             Case "Status"
                 PostStatus(New StationStatus(TimeSpan.FromSeconds(Number(Fields, "UpTime")), Number(Fields, "Enabled") <> 0,
                     Number(Fields, "Running") <> 0, Number(Fields, "ReaderOnLine") <> 0, Text(Fields, "Name"), Text(Fields, "Alias")))

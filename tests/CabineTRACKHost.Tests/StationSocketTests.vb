@@ -42,11 +42,20 @@ Public Class StationSocketTests
 
                 Dim Sess As RenleTro.NAAP.Session = RenleTro.NAAP.Session.Connect(New IPEndPoint(IPAddress.Loopback, App.Configuration.ListenPort), New IPEndPoint(IPAddress.Parse("127.0.0.2"), 0))
                 Dim Chn As RenleTro.NAAP.Channel = Sess.StartChannel(AppConst.CHNNUM_COMM)
+                Dim Pinged As Boolean = False
+                AddHandler Chn.MSGReceived, Sub(c, Msg)
+                                                Pinged = Msg.MSGPayload.Contains("ID=Comm_Status")
+                                                Msg.SendRPY("ID=Comm_Status;OK=1")
+                                            End Sub
                 Chn.TrySendMSG("MSG ID=Status;Enabled=1;Running=1;ReaderOnLine=1;UpTime=60", New RenleTro.NAAP.Reply())
+                Chn.TrySendMSG("ID=Comm_Status", New RenleTro.NAAP.Reply())
                 Chn.TrySendMSG("ID=Tag;Epc=3E8;ReaderId=1;Antenna=2;SubCodes=10:20:1", New RenleTro.NAAP.Reply())
                 Assert.True(WaitFor(Function() Watcher.Changes.Contains(Subscriber.Change(StationEventType.StationStatusChanged, "Naap"))))
                 Assert.True(WaitFor(Function() CInt(Sql("CabineTRACK", "SELECT COUNT(*) FROM TagObservations WHERE StationName = 'Naap' AND TagUniqueId = 1000")) = 1))
                 Assert.Equal("1", CStr(Sql("CabineTRACK", "SELECT COUNT(*) FROM TagObservationSubCodes s JOIN TagObservations o ON o.RecordId = s.RecordId WHERE o.StationName = 'Naap'")))
+                ' The host's ping was answered, and its reply read before the tag that followed it.
+                Assert.True(WaitFor(Function() Pinged))
+                Assert.Equal("0", CStr(Sql("CabineTRACK", "SELECT COUNT(*) FROM EventLog WHERE Message LIKE '%WaitSuccess failed%'")))
 
                 Dim Xml As New XmlConnection(Connect("127.0.0.3", App.Configuration.ListenPort + 1))
                 Dim Acks As New List(Of Integer)
