@@ -39,6 +39,13 @@ Public Class CoreMonitorControl
         StartThread()
     End Sub
 
+    ''' <summary>True while the link is open and not told to stop.</summary>
+    Public ReadOnly Property IsConnected As Boolean
+        Get
+            Return Not mThreadShutdownEvent.WaitOne(0) AndAlso mChannel IsNot Nothing AndAlso CType(mChannel, ICommunicationObject).State = CommunicationState.Opened
+        End Get
+    End Property
+
     Public Function GetAlarms() As List(Of AlarmObservation)
         Return mChannel.GetAlarms()
     End Function

@@ -117,6 +117,8 @@ Partial Public Class frmMain
                 If _coreUiControl IsNot Nothing Then
                     RemoveHandler _coreUiControl.ConnectionStatusChanged, AddressOf OnUiConnectionStatusChanged
                     RemoveHandler _coreUiControl.StationChanged, AddressOf OnStationEvent
+                    ' Its link is ended as the monitor's is below, so its thread ends with the service.
+                    _coreUiControl.Stop(0)
                 End If
                 ApplyMonitorStatus(Me.tslUI, "UI", False)
             Case "CabineTRACKHostMonitor"
@@ -171,6 +173,8 @@ Partial Public Class frmMain
             For Each station As StationInfo In stations
                 UpdateStationRow(station)
             Next
+            ' The monitor's open alarms are painted on the rows just listed, whichever link connected first.
+            If _coreMonitorControl IsNot Nothing AndAlso _coreMonitorControl.IsConnected Then OnMonitorConnectionStatusChanged(_coreMonitorControl, True)
         End If
     End Sub
 

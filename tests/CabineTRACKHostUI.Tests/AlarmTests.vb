@@ -71,14 +71,19 @@ Public Class AlarmTests
     End Sub
 
     <Fact>
-    Public Sub OpenAlarmsAndCallbacksArePaintedAndAnAcceptedAcknowledgementClearsTheRow()
+    Public Sub OpenAlarmsArePaintedWhicheverLinkConnectsFirstCallbacksTooAndAnAcceptedAcknowledgementClearsTheRow()
         CabineTRACK_Host_UI.App.Configuration.CoreMonitorEndpointName = Global.My.MySettings.Default.CoreMonitorEndpointName
+        CabineTRACK_Host_UI.App.Configuration.CoreEndpointName = Global.My.MySettings.Default.CoreEndpointName
         Dim Form = ShowMainForm()
         Raise(Form, StationEventType.Added, Station("A"))
-        Raise(Form, StationEventType.Added, Station("B"))
-        Using Monitor As New FakeMonitorService(Alarm("A", AlarmType.HighTemperature), Alarm("Gone", AlarmType.PowerLoss))
+        Using Monitor As New FakeMonitorService(Alarm("A", AlarmType.HighTemperature), Alarm("C", AlarmType.LowTemperature), Alarm("Gone", AlarmType.PowerLoss)),
+              Host As New FakeHostService(Station("B"), Station("C"))
             Assert.True(PumpUntil(Function() AlarmCell(Form, 0).Style.BackColor = Color.Red))
             Assert.True(PumpUntil(Function() Form.tsslMonitorServiceStatus.Text = "Monitor: Running"))
+            ' The host service's rows are listed only after the monitor link has connected.
+            SetHostServiceRunning(True)
+            Assert.True(PumpUntil(Function() RowNames(Form) = "A;B;C"), RowNames(Form))
+            Assert.True(PumpUntil(Function() AlarmCell(Form, 2).Style.BackColor = Color.Red))
             Monitor.Notify(Alarm("B", AlarmType.DoorOpen))
             Assert.True(PumpUntil(Function() AlarmCell(Form, 1).Style.BackColor = Color.Red))
             ClickCell(Form, 6, 0)

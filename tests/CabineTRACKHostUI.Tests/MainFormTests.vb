@@ -41,8 +41,10 @@ Public Class MainFormTests
             Assert.True(PumpUntil(Function() Form.tsslMonitorServiceStatus.Text = "Monitor: Stopped"))
             SetHostServiceRunning(True)
             Assert.True(PumpUntil(Function() Form.tsslHostServiceStatus.Text = "UI Connection: Running"))
+            Dim Link = CType(GetType(frmMain).GetField("_coreUiControl", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Form), CoreUIControl)
             SetHostServiceRunning(False)
             Assert.True(PumpUntil(Function() Form.tsslHostServiceStatus.Text = "UI: Stopped"))
+            Assert.True(Link.ShutdownSignal.WaitOne(0), "the link to the stopped service is ended")
         End Using
     End Sub
 
