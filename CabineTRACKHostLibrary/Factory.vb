@@ -90,9 +90,10 @@ Public Module ValueHelper
         Return Coerce(Value, chkForgiving, Function(v) System.Convert.ToUInt32(v))
     End Function
 
-    ''' <summary>A tag gives its unique id.</summary>
+    ''' <summary>A tag gives its unique id; a 64-bit unsigned id goes bit for bit, so one with its top bit set fits too.</summary>
     Public Function GetLong(Value As Object, Optional chkForgiving As Boolean = False) As Long
         If TypeOf Value Is IAWCTag Then Value = DirectCast(Value, IAWCTag).UniqueId
+        If TypeOf Value Is ULong Then Value = BitConverter.ToInt64(BitConverter.GetBytes(CULng(Value)), 0)
         Return Coerce(Value, chkForgiving, Function(v) System.Convert.ToInt64(v))
     End Function
 

@@ -131,7 +131,7 @@ BEGIN
     FROM Stations WHERE StationName = @StationNameOrFqdn OR IPAddress = @StationNameOrFqdn;
 END
 GO
--- One count for each sub-code row; the observation row itself is not counted.
+-- One count for the observation and one for each sub-code.
 CREATE PROCEDURE spAddTagObservation @ObsTime DATETIME2, @TagUniqueId BIGINT, @TagEnvironmentID SMALLINT,
     @PollingProfileID SMALLINT, @TagAFI INT, @TagPartNo NVARCHAR(50), @TagSerialNo INT, @TagPaletteSize TINYINT,
     @TagDSFID TINYINT, @TagMfdID INT, @ReaderName NVARCHAR(50), @ReaderId NVARCHAR(50), @Antenna INT,
@@ -139,14 +139,12 @@ CREATE PROCEDURE spAddTagObservation @ObsTime DATETIME2, @TagUniqueId BIGINT, @T
     @Comment NVARCHAR(255), @ProviderBasedScrap BIT, @GroupId INT, @Code3 INT, @Code4 INT, @AwcCodeFlags AwcCodeFlagList READONLY
 AS
 BEGIN
-    SET NOCOUNT ON;
     INSERT INTO TagObservations (Timestamp, ObsType, TagUniqueId, TagEnvironmentID, PollingProfileID, TagAFI, TagPartNo,
         TagSerialNo, TagPaletteSize, TagDSFID, TagMfdID, StationName, ReaderId, Antenna, Location, UserId, LocationCode,
         DefectCode, Comment, ProviderBasedScrap, GroupId, Code3, Code4)
     VALUES (@ObsTime, @ObsType, @TagUniqueId, @TagEnvironmentID, @PollingProfileID, @TagAFI, @TagPartNo,
         @TagSerialNo, @TagPaletteSize, @TagDSFID, @TagMfdID, @ReaderName, @ReaderId, @Antenna, @Location, @UserId, @LocationCode,
         @DefectCode, @Comment, ISNULL(@ProviderBasedScrap, 0), @GroupId, @Code3, @Code4);
-    SET NOCOUNT OFF;
     INSERT INTO TagObservationSubCodes (RecordId, Code1, Code2, Flag1)
     SELECT (SELECT MAX(RecordId) FROM TagObservations), Code1, Code2, Flag1 FROM @AwcCodeFlags;
 END
@@ -216,7 +214,7 @@ BEGIN
 END
 GO
 -- A socket station's observation. One count for the observation and one for each sub-code, which
--- come as the text "... (Code1 a, Code2 b, Flag1 True;(Code1 c, Code2 d, Flag1 False".
+-- come as the text "... (Code1 a, Code2 b, Flag1 True);(Code1 c, Code2 d, Flag1 False)".
 CREATE PROCEDURE spInsertTagObservation @Timestamp DATETIME, @TagId NVARCHAR(100), @TagUniqueIdStart INT,
     @TagUniqueIdLen INT, @TagUniqueId NVARCHAR(100), @StationName NVARCHAR(50), @ReaderId SMALLINT, @Antenna SMALLINT,
     @SubscriptionID INT, @Location NVARCHAR(100), @UserId NVARCHAR(50), @LocationCode NVARCHAR(50),
@@ -242,7 +240,7 @@ BEGIN
     SELECT (SELECT MAX(RecordId) FROM TagObservations),
            SUBSTRING(Item, 7, CHARINDEX(', Code2 ', Item) - 7),
            SUBSTRING(Item, CHARINDEX(', Code2 ', Item) + 8, CHARINDEX(', Flag1 ', Item) - CHARINDEX(', Code2 ', Item) - 8),
-           CASE WHEN SUBSTRING(Item, CHARINDEX(', Flag1 ', Item) + 8, 10) = 'True' THEN 1 ELSE 0 END
+           CASE WHEN SUBSTRING(Item, CHARINDEX(', Flag1 ', Item) + 8, 10) = 'True)' THEN 1 ELSE 0 END
     FROM Codes WHERE Item <> '';
 END
 GO

@@ -247,7 +247,7 @@ Public Class CabineTRACKData
 
 		Dim bolRetVal As Boolean = False
 		Dim strReturnMsg As String = ""
-		Dim intObsCount As Integer = 0
+		Dim intObsCount As Integer = 1
 
 		Try
 			Using conn As New SqlClient.SqlConnection(ConfigHelper.GetDefaultConnectionString())
@@ -312,8 +312,8 @@ Public Class CabineTRACKData
 
 					cmd.Connection = conn
 					conn.Open()
-					' The save counts as successful only when the rows reported equal the sub-code
-					' count. With no sub-codes that count is 0.
+					' The save counts as successful only when the rows reported equal the observation
+					' row plus the sub-code count. With no sub-codes that count is 1.
 					bolRetVal = cmd.ExecuteNonQuery() = intObsCount
 				End Using
 
@@ -550,9 +550,8 @@ Public Class CabineTRACKData
 	End Function
 
 	''' <summary>
-	''' The ULong id is narrowed with CLng, so ids above Long.MaxValue overflow. For example,
-	''' 9223372036854775808 throws, is logged, and returns 0. A database error also returns 0, the
-	''' same as a tag with no repairs.
+	''' The ULong id goes to the BIGINT parameter bit for bit, as the tag's id was saved. A database
+	''' error returns 0, the same as a tag with no repairs.
 	''' </summary>
 	Public Function GetTagRepairCount(TagUniqueId As ULong) As Integer Implements ICabineTRACKData.GetTagRepairCount
 		Dim stpw As Stopwatch = Stopwatch.StartNew()
@@ -562,7 +561,7 @@ Public Class CabineTRACKData
 			Using conn As SqlConnection = New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 				Using cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(ProcNameFindAllAwcCodeFlags, conn)
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.Parameters.AddWithValue(ParamNameTagUniqueId, CLng(TagUniqueId))
+					cmd.Parameters.AddWithValue(ParamNameTagUniqueId, GetLong(TagUniqueId))
 					conn.Open()
 					' A NULL result cannot convert to Integer. It throws, and the Catch returns 0.
 					intRetVal = CInt(cmd.ExecuteScalar)

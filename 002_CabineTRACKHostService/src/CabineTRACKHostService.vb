@@ -90,6 +90,9 @@ Public Class CabineTRACKHostService
                 Catch ex As ObjectDisposedException
                     ' A client that went away, as Mono's channels report it.
                     lostClients.Add(callback)
+                Catch ex As TimeoutException
+                    ' A client that stopped responding.
+                    lostClients.Add(callback)
                 End Try
             Next
 

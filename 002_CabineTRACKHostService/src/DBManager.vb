@@ -190,7 +190,7 @@ Public Class DBManager
             ' A missing unique id is sent as three nulls so the parameter list always has the same
             ' shape.
             If TagObs.TagUniqueId IsNot Nothing Then
-              oCmd.Parameters.Add(GetSqlParameter(oCmd, "TagUniqueIdStart", CUShort(TagObs.TagUniqueId)))
+              oCmd.Parameters.Add(GetSqlParameter(oCmd, "TagUniqueIdStart", CUShort(TagObs.TagUniqueId.Start)))
               oCmd.Parameters.Add(GetSqlParameter(oCmd, "TagUniqueIdLen", CUShort(TagObs.TagUniqueId.Len)))
               oCmd.Parameters.Add(GetSqlParameter(oCmd, "TagUniqueId", TagObs.TagUniqueId.Digits, False))
             Else
@@ -224,7 +224,7 @@ Public Class DBManager
                 SelectCount += TagObs.SubCodes.Count
                 SproutNonSprout &= "[from CTv4_2]"
                 For Each CodeFlag As TagObservation.AWCCodeFlag In TagObs.SubCodes
-                  SproutNonSprout &= String.Format("(Code1 {0}, Code2 {1}, Flag1 {2}", CodeFlag.Code1, CodeFlag.Code2, CodeFlag.Flag1) & ";"
+                  SproutNonSprout &= String.Format("(Code1 {0}, Code2 {1}, Flag1 {2})", CodeFlag.Code1, CodeFlag.Code2, CodeFlag.Flag1) & ";"
                 Next
                 ' Drops the trailing ';' so entries are separated but not terminated. With no
                 ' sub-codes the value stays "SopID ".

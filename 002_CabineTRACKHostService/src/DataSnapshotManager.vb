@@ -78,7 +78,7 @@ Public Class DataSnapshotManager : Inherits ThreadManager
 
     Public Sub AddTable(ByVal TableName As String)
         SyncLock mLockObject
-            ' The name is stored as given, with no upper-casing.
+            TableName = UCase(TableName)    ' All table names MUST be upper-case, as in SetTableNames
             If Not mTableNames.Contains(TableName) Then
                 mTableNames.Add(TableName)
             End If

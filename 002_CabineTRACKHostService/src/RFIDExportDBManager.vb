@@ -45,8 +45,8 @@ Public Class RFIDExportDBManager
                     If Me.mUnpostedTagObservations Is Nothing OrElse Me.mUnpostedTagObservations.Count = 0 Then mNewObservationsAvailable.Reset()
                     If Me.mUnpostedTagObservations IsNot Nothing Then
                         For Each TagObs In mUnpostedTagObservations
+                            ' An empty entry has no record to post, so it is passed over.
                             If TagObs Is Nothing Then
-                                CabineTRACK_Host_Service.DBManager.UpdateTagObservationPostDate(TagObs.RecordId)
                                 Continue For
                             End If
                             Dim RFIDExpRec = Me.TryConvertTagObservationToRFIDExportRecord(TagObs)
@@ -104,6 +104,7 @@ Public Class RFIDExportDBManager
 
     Protected Sub ShutdownManager()
         ToLog(RenleTro.Logger.LogLevel.Trace, "RFIDExport results buffer replay manager thread exited.")
+        Me.DbManager.Dispose()
         Me.DbManager = Nothing
     End Sub
 

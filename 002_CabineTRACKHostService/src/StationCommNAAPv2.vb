@@ -93,8 +93,8 @@ Public Class StationCommNAAPv2
     End Sub
 
     ''' <summary>
-    ''' mChannel is cleared in every case, even when another channel closed or the disconnect
-    ''' handling threw, so later sends return False.
+    ''' When the comm channel closes, mChannel is cleared, even when the disconnect handling threw,
+    ''' so later sends return False. Another channel's close leaves it as it is.
     ''' </summary>
     Protected Sub mSession_ChannelClosed(Channel As Channel)
         Try
@@ -104,7 +104,7 @@ Public Class StationCommNAAPv2
             End If
         Catch ex As Exception
         Finally
-            mChannel = Nothing
+            If Channel.ChnNum = AppConst.CHNNUM_COMM Then mChannel = Nothing
         End Try
     End Sub
 

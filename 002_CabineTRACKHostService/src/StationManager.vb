@@ -43,8 +43,10 @@ Public Class StationManager
 
 		lstCopy = New System.Collections.Generic.List(Of CabineTRACKHostLibrary.StationInfo)
 		' THE RETURNED LIST IS A SEPARATE LIST, SO CALLERS CAN ADD OR REMOVE ENTRIES WITHOUT
-		' CHANGING THE MANAGER'S LIST.
-		lstCopy.AddRange(mStnInfoList)
+		' CHANGING THE MANAGER'S LIST. IT IS COPIED UNDER THE LIST'S LOCK, AS THE RELOAD CHANGES IT.
+		SyncLock (mStnInfoList)
+			lstCopy.AddRange(mStnInfoList)
+		End SyncLock
 
 		Return (lstCopy)
 
@@ -254,6 +256,9 @@ Public Class StationManager
 		RemoveHandler CabineTRACKData.ClientTagObsReceived, AddressOf OnStationAWC_ClientTagObsReceived
 		RemoveHandler CabineTRACKData.ClientConnectionChanged, AddressOf OnStationAWC_ClientConnectionChange
 		RemoveHandler CabineTRACKData.DuplicateTagProduced, AddressOf OnStationAWC_DuplicateTagProduced
+
+		'STOP THE IDLE CHECK TIMER
+		mCheckForIdleStationsTimer.Dispose()
 
 		'TERMINATE THE LISTENERS
 		mNAAPListener.Dispose()
@@ -465,7 +470,7 @@ Public Class StationManager
 		Catch ex As System.Exception
 
 			Logger.Log(RenleTro.Logger.LogLevel.Error, "Error getting list of stations: {0}", New Object() {ex})
-			RetVal = True
+			RetVal = False
 
 		End Try
 

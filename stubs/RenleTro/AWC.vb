@@ -87,10 +87,6 @@ Namespace RenleTro.CabineTRACK.AWC
         Public Property Start As UShort
         Public Property Len As UShort
         Public Property Digits As String
-
-        Public Shared Narrowing Operator CType(Value As TagUniqueId) As UShort
-            Return Value.Start
-        End Operator
     End Class
 
     Public Class TagObservation

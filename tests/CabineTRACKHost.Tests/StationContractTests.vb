@@ -69,6 +69,10 @@ Public Class StationContractTests
         Assert.Equal(2, CInt(Sql("CabineTRACK", "SELECT COUNT(*) FROM TagObservationSubCodes")))
         Assert.Equal(2, Station.GetTagRepairCount(5001))
         Assert.False(Station.LogTagObservation(Obs).IsError)
+        ' A tag whose 64-bit id has its top bit set is saved and counted too.
+        Obs.Tag.UniqueId = &HF000000000000021UL
+        Assert.Equal(ErrorCode.NoError, Station.LogTagObservation_v2(Obs).ErrCode)
+        Assert.Equal(2, Station.GetTagRepairCount(&HF000000000000021UL))
     End Sub
 
     <Fact>

@@ -79,6 +79,27 @@ Public Class StationSocketTests
     End Sub
 
     <Fact>
+    Public Sub ANaapStationKeepsItsCommChannelWhenAnotherChannelCloses()
+        Prepare()
+        SetStations("Naap@127.0.0.2")
+        HostedService.Run(
+            Sub()
+                Assert.True(WaitForPort(App.Configuration.ListenPort))
+                ' The session's frames as they go on the wire: channel 2 opens and closes, then a
+                ' Comm_Status on the comm channel has the host ping back on it.
+                Dim Sock As Socket = Connect("127.0.0.2", App.Configuration.ListenPort)
+                Sock.Send(Text.Encoding.ASCII.GetBytes(String.Format("START 1 0 0{0}START 2 0 0{0}CLOSE 2 0 0{0}MSG 1 1 14{0}ID=Comm_Status", vbCrLf)))
+                Sock.ReceiveTimeout = 10000
+                Dim Heard As String = "", Buffer(4095) As Byte
+                Assert.True(WaitFor(Function()
+                                        Heard &= Text.Encoding.ASCII.GetString(Buffer, 0, Sock.Receive(Buffer))
+                                        Return Heard.Contains("MSG ID=Comm_Status;")
+                                    End Function), Heard)
+                Sock.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AStationSilentForAnHourGoesOffLine()
         Prepare()
         SetStations("Quiet@127.0.0.4")
