@@ -143,19 +143,22 @@ Public Class frmEditStation
 
 
         ' If alarms are off, the monitoring boxes are only filled with the stored values. Their
-        ' validator is built when the checkbox is first ticked.
+        ' validator is built when the checkbox is first ticked. Ticking it here runs its handler,
+        ' whose validator this one replaces: the handler's is unwired, this one wired in its place.
         If stnCfg.AlarmNotificationsActive Then
             cbAlarmNotificationsActive.Checked = True
             grpMonitorDetails.Enabled = True
 
             cbDoNotMonitorAfterHours.Checked = stnCfg.DoNotMonitorAfterHours
 
+            If _ValidatorGroupName IsNot Nothing Then RemoveHandler _ValidatorGroupName.ControlValidated, AddressOf ControlValidated
             _ValidatorGroupName = New FormValidator()
             Call _ValidatorGroupName.RegisterTextBox(txtGroupName, stnCfg.GroupName, AddressOf ValidateGroupName, True)
 
             Call _ValidatorGroupName.RegisterTextBoxForIntegerValueInRange(txtTagActivityMin, stnCfg.TagActivityMin)
             Call _ValidatorGroupName.RegisterTextBoxForIntegerValueInRange(txtTagActivityMax, stnCfg.TagActivityMax)
             Call _ValidatorGroupName.RegisterTextBoxForIntegerValueInRange(txtTagActivityTimePeriod, stnCfg.TagActivityTimePeriod)
+            AddHandler _ValidatorGroupName.ControlValidated, AddressOf ControlValidated
 
         Else
 
@@ -286,11 +289,11 @@ Public Class frmEditStation
             Me._StnConfig.DoNotMonitorAfterHours = cbDoNotMonitorAfterHours.Checked
             Me._StnConfig.GroupName = txtGroupName.Text
 
-            ' These boxes are parsed whether or not alarms are active. When alarms are off, they
-            ' still hold whatever text they had.
-            Me._StnConfig.TagActivityMin = CInt(txtTagActivityMin.Text)
-            Me._StnConfig.TagActivityMax = CInt(txtTagActivityMax.Text)
-            Me._StnConfig.TagActivityTimePeriod = CInt(txtTagActivityTimePeriod.Text)
+            ' These boxes are parsed whether or not alarms are active. When alarms are off, no
+            ' validator checks them, so text that is no whole number gives 0.
+            Integer.TryParse(txtTagActivityMin.Text, Me._StnConfig.TagActivityMin)
+            Integer.TryParse(txtTagActivityMax.Text, Me._StnConfig.TagActivityMax)
+            Integer.TryParse(txtTagActivityTimePeriod.Text, Me._StnConfig.TagActivityTimePeriod)
 
         End If
 

@@ -146,8 +146,8 @@ Partial Public Class frmMain
 
     Private Sub OnAlarmGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
         ' Column 0 holds the alarm key used to build the acknowledgement, so only clicks there
-        ' acknowledge.
-        If e.ColumnIndex = 0 Then
+        ' acknowledge; a click on the column's header (row -1) has no key.
+        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then
             Dim observation As New AlarmObservation(Me.dgvAlarms.Item(0, e.RowIndex).Value.ToString(), "Operator", DateTime.Now)
             ' The row changes only when the acknowledgement succeeds; with no monitor seen yet, none does.
             If _coreMonitorControl?.AcknowledgeAlarm(observation) Then

@@ -35,6 +35,7 @@ Partial Class frmMain
     Friend WithEvents CustomerManagementToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ViewLicensesInDatabaseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents activeInstancesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ActiveInstancesToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OnlineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents OfflineToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -185,7 +186,7 @@ Partial Class frmMain
         Me.VersionInformationToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.ShowChangeLogToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.CheckForUpdatesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ActiveInstancesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ActiveInstancesToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.OnlineToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.OfflineToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.AllToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
@@ -372,7 +373,7 @@ Partial Class frmMain
         'MenuStrip1
         '
         Me.MenuStrip1.ImageScalingSize = New System.Drawing.Size(20, 20)
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.CustomerManagementToolStripMenuItem, Me.InstancesToolStripMenuItem, Me.AboutToolStripMenuItem, Me.ActiveInstancesToolStripMenuItem})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.CustomerManagementToolStripMenuItem, Me.InstancesToolStripMenuItem, Me.AboutToolStripMenuItem, Me.ActiveInstancesToolStripMenuItem1})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(1587, 35)
@@ -601,12 +602,12 @@ Partial Class frmMain
         Me.CheckForUpdatesToolStripMenuItem.Size = New System.Drawing.Size(292, 32)
         Me.CheckForUpdatesToolStripMenuItem.Text = "Check For Updates"
         '
-        'ActiveInstancesToolStripMenuItem
+        'ActiveInstancesToolStripMenuItem1
         '
-        Me.ActiveInstancesToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OnlineToolStripMenuItem1, Me.OfflineToolStripMenuItem1, Me.AllToolStripMenuItem1, Me.DueForUpdateToolStripMenuItem1})
-        Me.ActiveInstancesToolStripMenuItem.Name = "ActiveInstancesToolStripMenuItem"
-        Me.ActiveInstancesToolStripMenuItem.Size = New System.Drawing.Size(118, 31)
-        Me.ActiveInstancesToolStripMenuItem.Text = "View Instances"
+        Me.ActiveInstancesToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OnlineToolStripMenuItem1, Me.OfflineToolStripMenuItem1, Me.AllToolStripMenuItem1, Me.DueForUpdateToolStripMenuItem1})
+        Me.ActiveInstancesToolStripMenuItem1.Name = "ActiveInstancesToolStripMenuItem1"
+        Me.ActiveInstancesToolStripMenuItem1.Size = New System.Drawing.Size(118, 31)
+        Me.ActiveInstancesToolStripMenuItem1.Text = "View Instances"
         '
         'OnlineToolStripMenuItem1
         '

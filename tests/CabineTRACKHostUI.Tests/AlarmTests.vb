@@ -87,6 +87,8 @@ Public Class AlarmTests
             Monitor.Notify(Alarm("B", AlarmType.DoorOpen))
             Assert.True(PumpUntil(Function() AlarmCell(Form, 1).Style.BackColor = Color.Red))
             ClickCell(Form, 6, 0)
+            ' A click on the column's header comes with row -1.
+            GetType(frmMain).GetMethod("OnAlarmGridCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {Form.dgvStations, New DataGridViewCellEventArgs(0, -1)})
             Assert.Empty(Monitor.Acknowledged)
             ClickCell(Form, 0, 1)
             Assert.Equal(Color.Red, AlarmCell(Form, 1).Style.BackColor)

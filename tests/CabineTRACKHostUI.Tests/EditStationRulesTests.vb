@@ -103,6 +103,14 @@ Public Class EditStationRulesTests
         Assert.False(Inactive.grpMonitorDetails.Enabled)
         Assert.Null(ClickOK(Inactive))
         Assert.Equal("False 3", String.Join(" ", Inactive.StnConfig.AlarmNotificationsActive, Inactive.StnConfig.TagActivityMin))
+        ' Text left in a box whose check went with the alarms is no number, and gives 0.
+        Dim Unticked = Open(Nothing, "D")
+        Unticked.cbAlarmNotificationsActive.Checked = True
+        Unticked.txtTagActivityMin.Text = "x"
+        Unticked.cbAlarmNotificationsActive.Checked = False
+        Unticked.txtDescription.Text = "d"
+        Assert.Null(ClickOK(Unticked))
+        Assert.Equal("False 0", String.Join(" ", Unticked.StnConfig.AlarmNotificationsActive, Unticked.StnConfig.TagActivityMin))
     End Sub
 
 End Class

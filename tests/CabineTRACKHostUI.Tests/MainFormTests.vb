@@ -30,7 +30,10 @@ Public Class MainFormTests
                     End Sub)
         Assert.True(Ui.Join(10000), "File > Exit ends the application")
         Assert.Contains("33, 44, 700, 500", File.ReadAllText(Directory.GetFiles(SettingsFileLocator.GetSettingsFilePath(), "*.config").Single()))
-        Assert.Equal(Moved, ShowMainForm().Bounds)
+        Dim Again As frmMain = ShowMainForm()
+        Assert.Equal(Moved, Again.Bounds)
+        ' Items of the earlier layout whose names differ only by case stay two items.
+        Assert.Equal("Active Instances 4", Again.activeInstancesToolStripMenuItem.Text & " " & Again.activeInstancesToolStripMenuItem.DropDownItems.Count)
     End Sub
 
     <Fact>
