@@ -6,11 +6,11 @@ set -euo pipefail
 cd "$(dirname "$0")"
 LOCK=${LOCK:-/tmp/CabineTRACKHost.lock}
 DATA=${DATA:-/var/tmp/CabineTRACK-sql}
-dotnet build 002_CabineTRACKHostService/src/CabineTRACKHostService.vbproj -nologo -v q
+dotnet build CabineTRACKHostService/src/CabineTRACKHostService.vbproj -nologo -v q
 dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q
 dotnet build stubs/Station/Station.vbproj -nologo -v q
 if ! (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then
-  dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll 14330 "$DATA" 002_CabineTRACKHostService/Database \
+  dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll 14330 "$DATA" CabineTRACKHostService/Database \
     > /tmp/CabineTRACK-sql.log 2>&1 &
   echo $! > /tmp/CabineTRACK-sql.pid
   until grep -q listening /tmp/CabineTRACK-sql.log; do sleep 0.2; done
@@ -18,7 +18,7 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then
 fi
 # The service reads its settings from the machine-wide application data folder (/usr/share on Mono).
 mkdir -p /usr/share/CabineTRACK
-cp 002_CabineTRACKHostService/CabineTrackHostSvc.Config.json /usr/share/CabineTRACK/
+cp CabineTRACKHostService/CabineTrackHostSvc.Config.json /usr/share/CabineTRACK/
 export MONO_IOMAP=all MONO_EVENTLOG_TYPE=${MONO_EVENTLOG_TYPE:-local:/tmp/CabineTRACK-eventlog}
-mono-service -l:"$LOCK" -d:002_CabineTRACKHostService/src/bin/Debug/net48 CabineTRACKHostService.exe
+mono-service -l:"$LOCK" -d:CabineTRACKHostService/src/bin/Debug/net48 CabineTRACKHostService.exe
 echo "service started; lock file $LOCK"

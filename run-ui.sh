@@ -3,8 +3,8 @@
 # display from :99 on).
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build 001_CabineTRACKHostUI/src/App.vbproj -nologo -v q
-cd 001_CabineTRACKHostUI/src/bin/Debug/net48
+dotnet build CabineTRACKHostUI/src/App.vbproj -nologo -v q
+cd CabineTRACKHostUI/src/bin/Debug/net48
 export MONO_IOMAP=all
 if [ -n "${DISPLAY:-}" ]; then
   exec mono App.exe

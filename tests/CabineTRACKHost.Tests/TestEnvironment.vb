@@ -13,7 +13,7 @@ Public Module TestEnvironment
     Public ReadOnly Property RepoRoot As String
         Get
             Dim Dir As String = AppDomain.CurrentDomain.BaseDirectory
-            While Not Directory.Exists(Path.Combine(Dir, "002_CabineTRACKHostService"))
+            While Not Directory.Exists(Path.Combine(Dir, "CabineTRACKHostService"))
                 Dir = Path.GetDirectoryName(Dir.TrimEnd(Path.DirectorySeparatorChar))
             End While
             Return Dir
@@ -25,12 +25,12 @@ Public Module TestEnvironment
         If mDatabase IsNot Nothing Then Return
         Dim Target As String = CabineTRACK_Host_Service.Configuration.CommonApplicationDataPath
         Directory.CreateDirectory(Target)
-        File.Copy(Path.Combine(RepoRoot, "002_CabineTRACKHostService", "CabineTrackHostSvc.Config.json"),
+        File.Copy(Path.Combine(RepoRoot, "CabineTRACKHostService", "CabineTrackHostSvc.Config.json"),
                   Path.Combine(Target, "CabineTrackHostSvc.Config.json"), True)
         Dim DataDir As String = Path.Combine(Path.GetTempPath(), "cabinetrack-test-" & Guid.NewGuid().ToString("N"))
         Dim Start As New ProcessStartInfo("dotnet", String.Format("""{0}"" 14330 ""{1}"" ""{2}""",
             Path.Combine(RepoRoot, "stubs", "SqlServer", "bin", "Debug", "net10.0", "SqlServer.dll"), DataDir,
-            Path.Combine(RepoRoot, "002_CabineTRACKHostService", "Database"))) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+            Path.Combine(RepoRoot, "CabineTRACKHostService", "Database"))) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         mDatabase = Process.Start(Start)
         AddHandler AppDomain.CurrentDomain.DomainUnload, Sub(s, e) mDatabase.Kill()
         Assert.StartsWith("listening", mDatabase.StandardOutput.ReadLine())

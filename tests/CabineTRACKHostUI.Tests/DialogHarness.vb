@@ -53,7 +53,7 @@ Public Module DialogHarness
             End While
             mProcess = Process.Start(New ProcessStartInfo("dotnet", String.Format("""{0}"" 14330 ""{1}"" ""{2}""",
                 Path.Combine(Root, "stubs", "SqlServer", "bin", "Debug", "net10.0", "SqlServer.dll"), Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")),
-                Path.Combine(Root, "002_CabineTRACKHostService", "Database"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                Path.Combine(Root, "CabineTRACKHostService", "Database"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Assert.StartsWith("listening", mProcess.StandardOutput.ReadLine())
         End Sub
 
