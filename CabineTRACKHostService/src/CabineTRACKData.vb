@@ -38,7 +38,7 @@ Public Class CabineTRACKData
 		Using conn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 			Using cmd As New SqlCommand(RFIDConstants.ProcNameGetItemBaseRecord, conn)
 				cmd.CommandType = CommandType.StoredProcedure
-				Dim ItemBaseParm As SqlParameter = cmd.Parameters.AddWithValue(RFIDConstants.NtItemBaseRecFldItemBase, ItemBase)
+				cmd.Parameters.AddWithValue(RFIDConstants.NtItemBaseRecFldItemBase, ItemBase)
 				conn.Open()
 				Using dr As SqlDataReader = cmd.ExecuteReader
 					If dr.Read Then
@@ -122,9 +122,7 @@ Public Class CabineTRACKData
 				conn.Open()
 				Using dr As SqlDataReader = cmd.ExecuteReader
 
-					Dim ibr As RFIDItemBaseRecord
 					While dr.Read
-						ibr = New RFIDItemBaseRecord
 						ltrRetval.Add(ValueHelper.GetString(dr.Item(RFIDConstants.NtItemBaseRecFldItemBase)))
 					End While
 				End Using
@@ -170,9 +168,7 @@ Public Class CabineTRACKData
 	''' </summary>
 	Public Function SetStationStatus(UpTime As TimeSpan, IsEnabled As Boolean, IsRunning As Boolean, ReaderOnLine As Boolean) As StationReply Implements ICabineTRACKData.SetStationStatus
 		Dim csCurr As ClientStatus = ClientStatus.NewClientStatus(UpTime, IsEnabled, IsRunning, ReaderOnLine)
-		Dim strrRetVal As StationReply_v2 = Nothing
-		strrRetVal = SetStationStatus_v2(csCurr)
-		Return CabTrackFactory.GetStationReply(strrRetVal)
+		Return CabTrackFactory.GetStationReply(SetStationStatus_v2(csCurr))
 	End Function
 
 	''' <summary>
@@ -239,9 +235,7 @@ Public Class CabineTRACKData
 	''' Version 1 entry point. It forwards to the v2 method and converts the reply to the old shape.
 	''' </summary>
 	Public Function LogTagObservation(TagObs As TagObservation) As StationReply Implements ICabineTRACKData.LogTagObservation
-		Dim strrRetVal As StationReply_v2 = Nothing
-		strrRetVal = LogTagObservation_v2(TagObs)
-		Return CabTrackFactory.GetStationReply(strrRetVal)
+		Return CabTrackFactory.GetStationReply(LogTagObservation_v2(TagObs))
 	End Function
 	Private Function AddTagRecord(tagObs As TagObservation) As Boolean
 
@@ -295,7 +289,7 @@ Public Class CabineTRACKData
 					cmd.Parameters.Add(CabTrackFactory.GetUShortParam(ParamNameCode3, tagObs.Code3, chkForgiving:=True))
 					cmd.Parameters.Add(CabTrackFactory.GetUShortParam(ParamNameCode4, tagObs.Code4, chkForgiving:=True))
 
-					Dim astCodeFlags As SqlParameter = cmd.Parameters.Add(CabTrackFactory.GetStructuredParam(ParamNameAwcCodeFlags, tagObs.SubCodes))
+					cmd.Parameters.Add(CabTrackFactory.GetStructuredParam(ParamNameAwcCodeFlags, tagObs.SubCodes))
 
 					' This text is built only as a diagnostic message. It is never sent back to
 					' the station.
@@ -349,7 +343,7 @@ Public Class CabineTRACKData
 					cmd.Parameters.Add(GetIntParam(ParamNameTagSerialNo, GetUInt(tag.SerialNo), chkForgiving:=True))
 					cmd.Parameters.Add(GetSmallIntParam(ParamNameTagMfdID, GetInt(tag.MfdId)))
 					conn.Open()
-					intRowCount = GetInt(cmd.ExecuteNonQuery())
+					intRowCount = cmd.ExecuteNonQuery()
 				End Using
 			End Using
 		Catch ex As Exception

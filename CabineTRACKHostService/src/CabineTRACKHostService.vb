@@ -50,8 +50,7 @@ Public Class CabineTRACKHostService
 
     Public Sub Unsubscribe() Implements CabineTRACKHostLibrary.ICabineTRACKHostService.Unsubscribe
         Logger.Log(LogLevel.Info, "A client has unsubscribed: {ID}", OperationContext.Current.SessionId)
-        ' Remove drops only the first matching entry and does nothing if the client is not
-        ' subscribed.
+        ' Every entry of the client goes; one that is not subscribed changes nothing.
         UnsubscribeClient(OperationContext.Current.GetCallbackChannel(Of ICabineTRACKHostServiceCallback))
     End Sub
 

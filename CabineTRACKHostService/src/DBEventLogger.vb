@@ -24,13 +24,13 @@ Public Class DBEventLogger
     End Sub
 
     Protected Overrides Function LogMessage(Timestamp As Date, Level As LogLevel, Fmt As String, ParamArray Params() As Object) As Boolean
-        ' Skipped or failed writes still return True.
+        ' Skipped writes, and writes that throw, still return True.
         Dim ret As Boolean = True
 
         ' TryEnter does not wait, so messages from other threads during a write are dropped, not
         ' queued.
         If Monitor.TryEnter(mLock) Then
-            ' Monitor is reentrant, so a nested call from MsgLog on this thread still passes
+            ' Monitor is reentrant, so a nested call from DBManager.LogEvent on this thread still passes
             ' TryEnter; this counter is what drops it.
             If mInLogging = 0 Then
                 mInLogging += 1

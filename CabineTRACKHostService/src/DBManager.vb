@@ -178,7 +178,7 @@ Public Class DBManager
 
     Dim bRet As Boolean = False
     Dim SproutNonSprout As String = ""
-    Dim SelectCount As Integer = 1
+    Dim ExpectedRowCount As Integer = 1
     Try
       Using oConn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
         Dim ErrMsg As String = ""
@@ -221,7 +221,7 @@ Public Class DBManager
                 ' Start at 1 for the observation row and add one per sub-code, so 3 sub-codes
                 ' expect 4 affected rows. Any other count, including -1 under SET NOCOUNT ON,
                 ' reports failure.
-                SelectCount += TagObs.SubCodes.Count
+                ExpectedRowCount += TagObs.SubCodes.Count
                 SproutNonSprout &= "[from CTv4_2]"
                 For Each CodeFlag As TagObservation.AWCCodeFlag In TagObs.SubCodes
                   SproutNonSprout &= String.Format("(Code1 {0}, Code2 {1}, Flag1 {2})", CodeFlag.Code1, CodeFlag.Code2, CodeFlag.Flag1) & ";"
@@ -232,7 +232,7 @@ Public Class DBManager
               End If
             End If
             oCmd.Parameters.Add(GetSqlParameter(oCmd, "SproutNonSprout", SproutNonSprout))
-            bRet = oCmd.ExecuteNonQuery() = SelectCount
+            bRet = oCmd.ExecuteNonQuery() = ExpectedRowCount
 
           End Using
         End If

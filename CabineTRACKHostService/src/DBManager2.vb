@@ -101,18 +101,18 @@ Public Class DBManager2
     Private Function UseDB2() As Boolean
 
         If Not m_instance.HasConnectionError() Then
-            If blLogError1 Then
+            If blConnectionError Then
                 Logger.Log(LogLevel.Information, "Data service successfully restored database connection.")
             End If
 
             ' The restored message is logged only on the first good check after a failed one.
-            blLogError1 = False
+            blConnectionError = False
         Else
-            blLogError1 = True
+            blConnectionError = True
         End If
 
         ' The database is used while the connection has no error.
-        Return Not blLogError1
+        Return Not blConnectionError
 
     End Function
 
@@ -129,17 +129,15 @@ Public Class DBManager2
 
         Try
             If Not Directory.Exists(BackupDirectory) Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(BackupDirectory)
+                Directory.CreateDirectory(BackupDirectory)
             End If
 
-            Dim PathName As String = BackupDirectory
-            Dim FileName As String = UIdentity
             Dim ExtendedText As String = "_log_offline_"
             Dim SourceFile As String
             Dim Stamp As DateTime = Now
             ' One file per identity per day, appended to, named like
             ' <identity>_log_offline_yyyyMMdd.txt.
-            SourceFile = Path.Combine(PathName, FileName & ExtendedText & Stamp.ToString("yyyyMMdd") & ".txt")
+            SourceFile = Path.Combine(BackupDirectory, UIdentity & ExtendedText & Stamp.ToString("yyyyMMdd") & ".txt")
             Using sw As New StreamWriter(SourceFile, True, Encoding.UTF8)
                 sw.WriteLine(Body)
             End Using
@@ -154,7 +152,7 @@ Public Class DBManager2
 #End Region
 
 #Region "SQL.Stuff"
-    Private blLogError1 As Boolean = Nothing
+    Private blConnectionError As Boolean = Nothing
     ''' <summary>
     ''' Resolved once from the application base folder, not the current directory.
     ''' </summary>

@@ -125,7 +125,7 @@ Public Class DataSnapshotManager : Inherits ThreadManager
                     ' Reset comes before the copy so that a request made while a copy runs leaves
                     ' the event set and causes one more copy afterwards. Without a reset the event
                     ' stays signalled and every turn of the loop would copy again.
-                    Dim bSnapshotForced As Boolean = mForceSnapshotEvent.Reset()
+                    mForceSnapshotEvent.Reset()
 
                     If BulkCopySnapshotTables() Then
                         ' The daily time is reread from configuration after each success, so a

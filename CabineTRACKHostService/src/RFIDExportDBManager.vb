@@ -2,7 +2,7 @@ Public Class RFIDExportDBManager
     Inherits RenleTro.Threading.ThreadManager
 
     Private mNewObservationsAvailable As New Threading.ManualResetEvent(False)
-    Protected DbManager As DBManager2
+    Protected mExportDbManager As DBManager2
     Protected mUnpostedTagObservations As List(Of RenleTro.CabineTRACK.AWC.TagObservation)
 
     Public Overrides ReadOnly Property Name As String
@@ -23,7 +23,7 @@ Public Class RFIDExportDBManager
         WaitHandles(0) = mNewObservationsAvailable
         WaitHandles(1) = CType(Me, RenleTro.Threading.IThreadManager).StopThreadSignaled
         Dim StopLoop As Boolean = False
-        Dim RetryParseMs As Integer = 500
+        Dim WaitMs As Integer = 500
         ' Static, so these keep their values between passes. The MinValue start makes the first
         ' connection test in LogEvery run at once.
         Static LastConnectAttempt As DateTime = DateTime.MinValue
@@ -33,10 +33,10 @@ Public Class RFIDExportDBManager
             If CType(Me, RenleTro.Threading.IThreadManager).StopThreadSignaled.WaitOne(0, False) Then
                 StopLoop = True
             Else
-                If DbManager.DBExists = False Then
+                If mExportDbManager.DBExists = False Then
                     ' While no database is available nothing is retrieved. LogEvery only retests
                     ' the connection when more than 24 hours have passed since the last test.
-                    LogEvery("RFIDExport DB Manager Connection Status", DbManager, GetConnectionString(), WasConnected, LastConnectAttempt)
+                    LogEvery("RFIDExport DB Manager Connection Status", mExportDbManager, GetConnectionString(), WasConnected, LastConnectAttempt)
                 Else
                     Retrieve100UnpostedTagObservations()
                     ' A manual-reset event stays set once signalled. It is cleared only when there
@@ -53,11 +53,11 @@ Public Class RFIDExportDBManager
                             ' An observation is removed only after its record was written, so a
                             ' failed record stays unposted and is retried on a later pass.
                             If Me.LogRFIDExportRecord(RFIDExpRec) = True Then
-                                CabineTRACK_Host_Service.DBManager.UpdateTagObservationPostDate(TagObs.RecordId)
+                                DBManager.UpdateTagObservationPostDate(TagObs.RecordId)
                             Else
                                 'Posting failed. Database connection was lost.
-                                DbManager.Dispose()
-                                RetryParseMs = 100
+                                mExportDbManager.Dispose()
+                                WaitMs = 100
                                 ' The rest of the batch is left in the database for a later
                                 ' retrieve.
                                 Exit For
@@ -66,14 +66,14 @@ Public Class RFIDExportDBManager
                     End If
                     If Me.mUnpostedTagObservations Is Nothing OrElse Me.mUnpostedTagObservations.Count = 0 Then
                         'No more active observations to process. Increase wait time.
-                        RetryParseMs = 10000
+                        WaitMs = 10000
                     Else
                         'Observations to process. Decrease wait time.
-                        RetryParseMs = 1000
+                        WaitMs = 1000
                     End If
                 End If
                 ' Returns early when new observations are signalled or a stop is requested.
-                Threading.WaitHandle.WaitAny(WaitHandles, RetryParseMs)
+                Threading.WaitHandle.WaitAny(WaitHandles, WaitMs)
             End If
         Loop While StopLoop = False
         LogMethod()
@@ -98,14 +98,14 @@ Public Class RFIDExportDBManager
     End Function
 
     Protected Sub InitManager()
-        Me.DbManager = DBManager2.GetInstance()
+        Me.mExportDbManager = DBManager2.GetInstance()
         ToLog(RenleTro.Logger.LogLevel.Trace, "RFIDExport results buffer replay manager thread started.")
     End Sub
 
     Protected Sub ShutdownManager()
         ToLog(RenleTro.Logger.LogLevel.Trace, "RFIDExport results buffer replay manager thread exited.")
-        Me.DbManager.Dispose()
-        Me.DbManager = Nothing
+        Me.mExportDbManager.Dispose()
+        Me.mExportDbManager = Nothing
     End Sub
 
     Protected Sub Retrieve100UnpostedTagObservations()
@@ -113,7 +113,7 @@ Public Class RFIDExportDBManager
             ' Cleared first so that a failed retrieve leaves Nothing rather than the previous
             ' batch, which would otherwise be posted a second time.
             Me.mUnpostedTagObservations = Nothing
-            CabineTRACK_Host_Service.DBManager.GetUnpostedTagObservations(100, Me.mUnpostedTagObservations)
+            DBManager.GetUnpostedTagObservations(100, Me.mUnpostedTagObservations)
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|Retrieve100UnpostedTagObservations|Unhandled exception: {0}", ex)
         End Try
@@ -122,7 +122,7 @@ Public Class RFIDExportDBManager
     Protected Function RetrieveNextUnpostedTagObservation() As RenleTro.CabineTRACK.AWC.TagObservation
         Try
             Dim Observation As RenleTro.CabineTRACK.AWC.TagObservation = Nothing
-            CabineTRACK_Host_Service.DBManager.GetNextUnpostedTagObservation(Observation)
+            DBManager.GetNextUnpostedTagObservation(Observation)
             Return Observation
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|RetrieveNextUnpostedTagObservation|Unhandled exception: {0}", ex)
@@ -180,8 +180,7 @@ Public Class RFIDExportDBManager
     Protected Function LogRFIDExportRecord(ByVal RFIDExpRec As RFIDExportRecord) As Boolean
         If RFIDExpRec Is Nothing Then Return False
         Try
-            Dim result As Boolean = Me.DbManager.InsertRFIDExportRecord(RFIDExpRec)
-            Return result
+            Return Me.mExportDbManager.InsertRFIDExportRecord(RFIDExpRec)
         Catch ex As Exception
             ToLog(RenleTro.Logger.LogLevel.Error, "ServiceManager|LogRFIDExportRecord|Unhandled exception: {0}", ex)
             Return False
@@ -192,10 +191,10 @@ Public Class RFIDExportDBManager
     ''' Always returns False. It reports only changes relative to WasConnected and updates both
     ''' ByRef values for the caller's static state.
     ''' </summary>
-    Private Function LogEvery(ByVal Suffix As String, ByVal SqlMgr As RenleTro.Data.SqlConnectionManager, ByVal ConnectionString As String, ByRef WasConnected As Boolean, ByRef WasTried As DateTime) As Boolean
+    Private Function LogEvery(ByVal Subject As String, ByVal SqlMgr As RenleTro.Data.SqlConnectionManager, ByVal ConnectionString As String, ByRef WasConnected As Boolean, ByRef WasTried As DateTime) As Boolean
         If SqlMgr.DBExists = False Then
             If WasConnected = True Then
-                ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is connecting.", Suffix)
+                ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is connecting.", Subject)
             End If
             Dim now As DateTime = Date.Now
             Dim diff As TimeSpan = now - WasTried
@@ -204,9 +203,9 @@ Public Class RFIDExportDBManager
                 Dim IsConnected As Boolean = SqlMgr.DBExists
                 If WasConnected = True Then
                     If IsConnected Then
-                        ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is connected.", Suffix)
+                        ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is connected.", Subject)
                     Else
-                        ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is currently not connected.", Suffix)
+                        ToLog(RenleTro.Logger.LogLevel.Debug, "{0} is currently not connected.", Subject)
                     End If
                 End If
                 WasConnected = IsConnected

@@ -110,7 +110,6 @@ Public Class StationManager
 		Const WI_MAX As Integer = 3
 
 		Dim eveWaits As WaitHandle()
-		Dim eveIndex As Integer
 
 		DoneFlag = False
 		ShutdownFlag = False
@@ -171,7 +170,7 @@ Public Class StationManager
 			Else
 
 				'WAIT FOR THE NEXT EVENT
-				eveIndex = WaitHandle.WaitAny(eveWaits)
+				WaitHandle.WaitAny(eveWaits)
 
 			End If
 		End While
@@ -845,42 +844,42 @@ Public Class StationManager
 
 	Protected Sub LogStationStatusEvent(ByVal StnStatusEvent As CabineTRACKHostLibrary.StationStatusEvent)
 
-		Dim FileName As String
+		Dim Message As String
 
 		If (StnStatusEvent.IsOnLineChanged) Then
 			If (StnStatusEvent.NewStatus.IsOnLine = True) Then
-				FileName = String.Format("Station {0} is now On-Line", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Station {0} is now On-Line", StnStatusEvent.StnConfig.Name)
 			Else
-				FileName = String.Format("Station {0} is now Off-Line", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Station {0} is now Off-Line", StnStatusEvent.StnConfig.Name)
 			End If
-			Logger.Log(RenleTro.Logger.LogLevel.Info, FileName, New Object() {})
+			Logger.Log(RenleTro.Logger.LogLevel.Info, Message, New Object() {})
 		End If
 
 		If (StnStatusEvent.IsEnabledChanged) Then
 			If (StnStatusEvent.NewStatus.IsEnabled = True) Then
-				FileName = String.Format("Monitoring at Station {0} is now enabled", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Monitoring at Station {0} is now enabled", StnStatusEvent.StnConfig.Name)
 			Else
-				FileName = String.Format("Monitoring at Station {0} is now disabled", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Monitoring at Station {0} is now disabled", StnStatusEvent.StnConfig.Name)
 			End If
-			Logger.Log(RenleTro.Logger.LogLevel.Info, FileName, New Object() {})
+			Logger.Log(RenleTro.Logger.LogLevel.Info, Message, New Object() {})
 		End If
 
 		If (StnStatusEvent.IsRunningChanged) Then
 			If (StnStatusEvent.NewStatus.IsRunning = True) Then
-				FileName = String.Format("Monitoring at Station {0} is now running", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Monitoring at Station {0} is now running", StnStatusEvent.StnConfig.Name)
 			Else
-				FileName = String.Format("Monitoring at Station {0} is now stopped", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("Monitoring at Station {0} is now stopped", StnStatusEvent.StnConfig.Name)
 			End If
-			Logger.Log(RenleTro.Logger.LogLevel.Info, FileName, New Object() {})
+			Logger.Log(RenleTro.Logger.LogLevel.Info, Message, New Object() {})
 		End If
 
 		If (StnStatusEvent.ReaderOnLineChanged) Then
 			If (StnStatusEvent.NewStatus.ReaderIsOnLine = True) Then
-				FileName = String.Format("RFID Reader Connection at Station {0} is now established", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("RFID Reader Connection at Station {0} is now established", StnStatusEvent.StnConfig.Name)
 			Else
-				FileName = String.Format("RFID Reader Connection at Station {0} is now disconnected", StnStatusEvent.StnConfig.Name)
+				Message = String.Format("RFID Reader Connection at Station {0} is now disconnected", StnStatusEvent.StnConfig.Name)
 			End If
-			Logger.Log(RenleTro.Logger.LogLevel.Info, FileName, New Object() {})
+			Logger.Log(RenleTro.Logger.LogLevel.Info, Message, New Object() {})
 		End If
 
 	End Sub

@@ -55,7 +55,7 @@ Public Class SvcMain
 
         mSysMgr = SystemManager.GetInstance()
 
-        ' Create the DCS Update UI service
+        ' Create the console's service
         mUIHost = New ServiceHost(GetType(CabineTRACKHostService))
 
         ' Open the host to start accepting connections
@@ -78,7 +78,7 @@ Public Class SvcMain
 
         ' Stop the service if it was previously running
         ' This call is system-blocking until the termination is complete
-        Dim bStopped As Boolean = mSysMgr.Stop(System.Threading.Timeout.Infinite)
+        mSysMgr.Stop(System.Threading.Timeout.Infinite)
 
         ' Close our own service host, if it doesn't get closed by SCM automatically
         mUIHost.Close()
@@ -221,7 +221,7 @@ Public Class SystemManager
         mStnMgr.Dispose()
         mDataSnapshotMgr.Dispose()
 
-        Dim bStatus As Boolean = mStnMgr.StopThread(System.Threading.Timeout.Infinite)
+        mStnMgr.StopThread(System.Threading.Timeout.Infinite)
         mDataSnapshotMgr.StopThread(System.Threading.Timeout.Infinite)
     End Sub
 
