@@ -23,7 +23,7 @@ Module SettingsFileLocator
     ''' Gets the folder that holds the settings file.
     ''' </summary>
     ''' <returns>The settings folder.</returns>
-    Friend Function GetSettingsFilePath() As String
+    Friend Function GetSettingsFolder() As String
         Static SettingsPath As String = Nothing
 
         If SettingsPath Is Nothing Then
@@ -61,27 +61,27 @@ Module SettingsFileLocator
     ''' <param name="Password">The password.</param>
     ''' <returns>The SQL connection string.</returns>
     Private Function SQLConnectionString(DataSource As String, InitialCatalog As String, IntegratedSecurity As Boolean, User As String, Password As String) As String
-        Dim x = New SqlConnectionStringBuilder
+        Dim builder = New SqlConnectionStringBuilder
 
         'Application name.
-        x.ApplicationName = My.Application.Info.Version.ToString(3)
+        builder.ApplicationName = My.Application.Info.Version.ToString(3)
 
         'Real values.
-        x.DataSource = DataSource
-        x.InitialCatalog = InitialCatalog
+        builder.DataSource = DataSource
+        builder.InitialCatalog = InitialCatalog
         ' With integrated security the stored user and password are never written into the
         ' connection string.
         If IntegratedSecurity Then
-            x.IntegratedSecurity = True
+            builder.IntegratedSecurity = True
         Else
             ' SQL authentication uses the stored user and password exactly as given, empty or not.
-            x.IntegratedSecurity = False
-            x.UserID = User
-            x.Password = Password
+            builder.IntegratedSecurity = False
+            builder.UserID = User
+            builder.Password = Password
         End If
 
         'Get the final connection string.
-        Return x.ConnectionString
+        Return builder.ConnectionString
     End Function
 
 

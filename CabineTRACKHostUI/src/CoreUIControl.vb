@@ -40,7 +40,7 @@ Public Class CoreUIControl
     End Sub
 
     ''' <summary>Tells the host service to reload its station list from the database.</summary>
-    Public Function ExportUnitSetting() As Boolean
+    Public Function UpdateStationList() As Boolean
         Return mChannel.UpdateStationList()
     End Function
 

@@ -21,7 +21,7 @@ Public Class DBManager
         ' Only a non-empty decrypted string counts as configured. The flag is passed to AddParam
         ' for the alias and group name parameters.
         mDBConfigured = Not String.IsNullOrEmpty(mDBConnStr)
-        mLogDir = System.IO.Path.Combine(Global.App.Holders.SettingsFileLocator.GetSettingsFilePath(), My.Resources.UIStrings.LogDirectoryName)
+        mLogDir = System.IO.Path.Combine(Global.App.Holders.SettingsFileLocator.GetSettingsFolder(), My.Resources.UIStrings.LogDirectoryName)
     End Sub
 
     Public Shared Function GetInstance() As DBManager
@@ -51,11 +51,11 @@ Public Class DBManager
     End Function
 
     <MethodImpl(MethodImplOptions.Synchronized)>
-    Public Function UpdateStation(StnInfo As StationConfig) As Boolean
+    Public Function UpdateStation(StnConfig As StationConfig) As Boolean
         Try
             Using conn = GetConnection(mDBConnStr)
                 Dim cmd = GetCommand(My.Resources.UIStrings.Sql_StationUpd, conn)
-                cmd.Parameters.AddRange(GetStationParams(StnInfo))
+                cmd.Parameters.AddRange(GetStationParams(StnConfig))
                 OpenConnection(conn)
                 ' Only exactly one affected row counts as success. Zero rows or several rows both
                 ' give False.
@@ -70,11 +70,11 @@ Public Class DBManager
     End Function
 
     <MethodImpl(MethodImplOptions.Synchronized)>
-    Private Function InsertStation(ByVal StnInfo As StationConfig) As Boolean
+    Private Function InsertStation(ByVal StnConfig As StationConfig) As Boolean
         Try
             Using conn = GetConnection(mDBConnStr)
                 Dim cmd = GetCommand(My.Resources.UIStrings.Sql_StationIns, conn)
-                cmd.Parameters.AddRange(GetStationParams(StnInfo))
+                cmd.Parameters.AddRange(GetStationParams(StnConfig))
                 OpenConnection(conn)
                 Return cmd.ExecuteNonQuery() = 1
             End Using
@@ -90,7 +90,7 @@ Public Class DBManager
             Using conn = GetConnection(mDBConnStr)
                 Dim cmd = GetCommand(My.Resources.UIStrings.Sql_StationDel, conn)
                 ' The parameter name from resources must match the placeholder in the SQL text.
-                Dim param = AddParam(cmd, My.Resources.UIStrings.Sql_StationDel_ParamStationName, Name)
+                AddParam(cmd, My.Resources.UIStrings.Sql_StationDel_ParamStationName, Name)
                 OpenConnection(conn)
                 Return cmd.ExecuteNonQuery() = 1
             End Using
@@ -105,9 +105,9 @@ Public Class DBManager
         Try
             Using conn = GetConnection(mDBConnStr)
                 Dim cmd = GetCommand(My.Resources.UIStrings.Sql_LogEventIns, conn)
-                Dim param = AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Timestamp, Timestamp)
-                param = AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Level, Level)
-                param = AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Message, Message)
+                AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Timestamp, Timestamp)
+                AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Level, Level)
+                AddParam(cmd, My.Resources.UIStrings.Sql_LogEventIns_ParamName_Message, Message)
                 OpenConnection(conn)
                 Return cmd.ExecuteNonQuery() = 1
             End Using
@@ -152,26 +152,24 @@ Public Class DBManager
         Dim params(11) As SqlParameter
         params(0) = AddParam(My.Resources.UIStrings.ParamName_Station_Name, StnConfig.Name)
         params(1) = AddParam(My.Resources.UIStrings.ParamName_Station_Description, StnConfig.Description)
-        params(2) = AddParam(My.Resources.UIStrings.ParamName_Station_Status, CType(StnConfig.StationStatus, String))
+        params(2) = AddParam(My.Resources.UIStrings.ParamName_Station_Status, StnConfig.StationStatus)
         params(3) = AddParam(My.Resources.UIStrings.ParamName_Station_ID, StnConfig.StationId)
         params(4) = AddParam(My.Resources.UIStrings.ParamName_Station_Alias, StnConfig.StationAlias, , mDBConfigured)
         ' In VB, CType of True to Integer gives -1, not 1. False gives 0.
         params(5) = AddParam(My.Resources.UIStrings.ParamName_Station_AlarmNotifications, CType(StnConfig.AlarmNotificationsActive, Integer))
         params(6) = AddParam(My.Resources.UIStrings.ParamName_Station_NoMonitorAfterHours, CType(StnConfig.DoNotMonitorAfterHours, Integer))
         params(7) = AddParam(My.Resources.UIStrings.ParamName_Station_GroupName, StnConfig.GroupName, , mDBConfigured)
-        params(8) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityMin, CType(StnConfig.TagActivityMin, Integer))
-        params(9) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityMax, CType(StnConfig.TagActivityMax, Integer))
-        ' Converting to Integer rounds to the nearest even value. If the property holds a
-        ' fraction, 2.5 is stored as 2 and 3.5 as 4.
-        params(10) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityPeriod, CType(StnConfig.TagActivityTimePeriod, Integer))
+        params(8) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityMin, StnConfig.TagActivityMin)
+        params(9) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityMax, StnConfig.TagActivityMax)
+        params(10) = AddParam(My.Resources.UIStrings.ParamName_Station_ActivityPeriod, StnConfig.TagActivityTimePeriod)
         params(11) = AddParam(My.Resources.UIStrings.ParamName_Station_IPAddress, StnConfig.StationIpAddress)
         Return params
     End Function
 
     <MethodImpl(MethodImplOptions.Synchronized)>
-    Public Function AddStation(ByVal StnInfo As StationConfig, ByVal SeqNum As Integer) As Boolean
+    Public Function AddStation(ByVal StnConfig As StationConfig, ByVal SeqNum As Integer) As Boolean
         ' 1 and 0 convert to True and False.
-        If InsertStation(StnInfo) Then
+        If InsertStation(StnConfig) Then
             Return 1
         End If
         Return 0
@@ -183,8 +181,8 @@ Public Class DBManager
             Using conn = GetConnection(mDBConnStr)
                 Dim cmd = GetCommand(My.Resources.UIStrings.Sql_TagObsUpd_PostDate, conn)
                 ' The post date is the UTC time at execution, not a time chosen by the caller.
-                Dim param = AddParam(cmd, My.Resources.UIStrings.Sql_TagObsUpd_PostDate_ParamPostDate, DateTime.UtcNow)
-                param = AddParam(cmd, My.Resources.UIStrings.Sql_TagObsUpd_PostDate_ParamRecId, RecordId)
+                AddParam(cmd, My.Resources.UIStrings.Sql_TagObsUpd_PostDate_ParamPostDate, DateTime.UtcNow)
+                AddParam(cmd, My.Resources.UIStrings.Sql_TagObsUpd_PostDate_ParamRecId, RecordId)
                 OpenConnection(conn)
                 Return cmd.ExecuteNonQuery() = 1
             End Using
@@ -222,7 +220,7 @@ Public Class DBManager
     Private Sub LogEvent(ByVal LogFileName As String, ByVal LogText As String)
         Try
             If Not System.IO.Directory.Exists(mLogDir) Then
-                Dim dirInfo = System.IO.Directory.CreateDirectory(mLogDir)
+                System.IO.Directory.CreateDirectory(mLogDir)
             End If
             ' The name is built from UTC time. Whatever part of the time the format string keeps
             ' decides when a new file starts.

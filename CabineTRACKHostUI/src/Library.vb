@@ -1,29 +1,3 @@
-Namespace App.Holders
-    ''' <summary>
-    ''' The names of the stored settings (My.Settings) that the first run imports.
-    ''' </summary>
-    Friend NotInheritable Class CloudWatchBase
-        Public Const Setting As String = "CoreEndpointName"
-        Public Const DatabaseSetting As String = "DBConnString"
-        Public Const BrokerSetting As String = "CoreMonitorEndpointName"
-        Public Const BrokerUsernameSetting As String = "BrokerUsername"
-        Public Const BrokerPasswordSetting As String = "BrokerPassword"
-    End Class
-End Namespace
-
-Namespace Library.Interfaces
-    ''' <summary>
-    ''' Reads the stored settings (My.Settings) by name.
-    ''' </summary>
-    Friend NotInheritable Class FileService
-        Public Shared ReadOnly Property Instance As New FileService()
-
-        Public Function GetString(Name As String) As String
-            Return CStr(My.Settings(Name))
-        End Function
-    End Class
-End Namespace
-
 Namespace Library.Security
     ''' <summary>
     ''' The stored settings' encryption, with the key from the resources: the Westwind configuration

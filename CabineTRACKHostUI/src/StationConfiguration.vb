@@ -105,26 +105,24 @@ Public Class StationConfiguration
     End Sub
 
     Protected Overrides Function OnCreateDefaultProvider(sectionName As String, configData As Object) As IConfigurationProvider
-        Dim Provider = New XmlFileConfigurationProvider(Of StationConfiguration)
-
         ' The settings folder must exist before the file can be written there. CreateDirectory
         ' also creates the missing parent folders.
-        If Not IO.Directory.Exists(SettingsFileLocator.GetSettingsFilePath()) Then
-            IO.Directory.CreateDirectory(SettingsFileLocator.GetSettingsFilePath())
+        If Not IO.Directory.Exists(SettingsFileLocator.GetSettingsFolder()) Then
+            IO.Directory.CreateDirectory(SettingsFileLocator.GetSettingsFolder())
         End If
 
-        Dim FileName = New ConfigurationFileConfigurationProvider(Of StationConfiguration) _
+        Dim Provider = New ConfigurationFileConfigurationProvider(Of StationConfiguration) _
             With {.ConfigurationSection = sectionName}
 
-        With FileName
-            .ConfigurationFile = IO.Path.Combine(SettingsFileLocator.GetSettingsFilePath(), My.Resources.MODULE_NAME_UI_CoreConfigurationFileName)
+        With Provider
+            .ConfigurationFile = IO.Path.Combine(SettingsFileLocator.GetSettingsFolder(), My.Resources.MODULE_NAME_UI_CoreConfigurationFileName)
             ' The properties named by this resource are stored encrypted, using the key given on
             ' the next line.
             .PropertiesToEncrypt = My.Resources.MODULE_NAME_UI_ThrowExceptions
             .EncryptionKey = My.Resources.MODULE_NAME_UI_RegistryThrowExceptions
         End With
 
-        Return FileName
+        Return Provider
     End Function
 
 End Class

@@ -236,7 +236,7 @@ Public Class frmEditStation
             If Not _ValidatorAliasName.ValidateForm() Then
                 MessageBox.Show("An error has been detected in the 'Station Alias' panel." & vbCrLf & vbCrLf & "Make sure input values are in the valid range.", My.Resources.Caption_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
-                Dim blnFocused As Boolean = txtStationAliasName.Focus()
+                txtStationAliasName.Focus()
 
                 Return False
 

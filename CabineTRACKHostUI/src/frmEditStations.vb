@@ -18,7 +18,7 @@ Public Class frmEditStations
     Public ReadOnly Property IsChanged As Boolean
 
     ''' <summary>True once a station was saved or deleted: the host service must reload its station list.</summary>
-    Public ReadOnly Property IsUnitExport As Boolean
+    Public ReadOnly Property IsStationListReloadNeeded As Boolean
 
     Public Sub New()
         Text = "Edit Stations"
@@ -61,7 +61,7 @@ Public Class frmEditStations
     Private Sub Saved(Done As Boolean)
         If Not Done Then MessageBox.Show("The station list could not be saved to the database.", My.Resources.Caption_Error, MessageBoxButtons.OK, MessageBoxIcon.Error)
         _IsChanged = _IsChanged OrElse Done
-        _IsUnitExport = _IsChanged
+        _IsStationListReloadNeeded = _IsChanged
         LoadStations()
     End Sub
 End Class

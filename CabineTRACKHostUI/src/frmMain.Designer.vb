@@ -136,8 +136,6 @@ Partial Class frmMain
     Friend WithEvents colAlias As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents colConfig As System.Windows.Forms.DataGridViewTextBoxColumn
     'Other names of the station grid and of the status labels.
-    Friend dgvStations, dgvGlobalLinkageStationsList, dgvAlarms As System.Windows.Forms.DataGridView
-    Friend tsslDatabase, tsslCoreService, tslUI, tsslMonitorService, tslMisc As System.Windows.Forms.ToolStripStatusLabel
 
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
@@ -286,14 +284,6 @@ Partial Class frmMain
         Me.pnlStationStatus = New System.Windows.Forms.Panel()
         Me.chkKeepWindowOnTop = New System.Windows.Forms.CheckBox()
         Me.chkMinimizeToSysTray = New System.Windows.Forms.CheckBox()
-        Me.dgvStations = Me.dgvStationStatus
-        Me.dgvGlobalLinkageStationsList = Me.dgvStationStatus
-        Me.dgvAlarms = Me.dgvStationStatus
-        Me.tsslDatabase = Me.tsslDatabaseStatus
-        Me.tsslCoreService = Me.tsslHostServiceStatus
-        Me.tslUI = Me.tsslHostServiceStatus
-        Me.tsslMonitorService = Me.tsslMonitorServiceStatus
-        Me.tslMisc = Me.tsslMonitorServiceStatus
         Me.MenuBar.SuspendLayout()
         Me.StatusBar.SuspendLayout()
         CType(Me.SplitContainer1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -1222,7 +1212,7 @@ Partial Class frmMain
         Me.dgvStationStatus.Dock = System.Windows.Forms.DockStyle.Fill
         Me.dgvStationStatus.ReadOnly = True
         Me.dgvStationStatus.RowHeadersVisible = False
-        AddHandler Me.dgvAlarms.CellClick, AddressOf OnAlarmGridCellClick
+        AddHandler Me.dgvStationStatus.CellClick, AddressOf OnAlarmGridCellClick
         Me.colName.HeaderText = "Name"
         Me.colAlias.HeaderText = "Alias"
         Me.colDescription.FillWeight = 200.0!

@@ -5,7 +5,7 @@ Partial Public Class frmMain
     Private ReadOnly _configurationLock As New Object()
 
     ''' <summary>
-    ''' The window and the station order come back from the settings, then the services start.
+    ''' The window and the two check boxes come back from the settings, then the services start.
     ''' </summary>
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
@@ -22,7 +22,7 @@ Partial Public Class frmMain
         SaveWindowState()
         App.Configuration.KeepWindowOnTop = KeepWindowOnTop
         App.Configuration.MinimizeToSysTray = MinimizeToSysTray
-        App.Configuration.StationViewOrder = String.Join(";", dgvStations.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Tag))
+        App.Configuration.StationViewOrder = String.Join(";", dgvStationStatus.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Tag))
         App.Configuration.Write()
     End Sub
 

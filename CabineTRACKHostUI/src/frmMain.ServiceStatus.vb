@@ -60,7 +60,6 @@ Partial Public Class frmMain
         App.Configuration.WindowState = Me.WindowState
         App.Configuration.SavedSplitterDistance = Me.SplitContainer1.SplitterDistance
         App.Configuration.SpecifyStationsListSize = Me.FrameStationsList.Size
-        Dim test As Boolean = App.Configuration.RememberAlarmPauseState
     End Sub
 
     Protected Sub RestoreWindowState()
@@ -96,7 +95,7 @@ Partial Public Class frmMain
         If Me.InvokeRequired Then
             ' Calls from a background thread are posted to the UI thread and this call returns at
             ' once; the handler runs again there, where the InvokeRequired check is false.
-            Dim asyncResult As IAsyncResult = Me.BeginInvoke(New ServiceMonitor.StatusChangedDelegate(AddressOf OnServiceStatusChanged), serviceName, status)
+            Me.BeginInvoke(New ServiceMonitor.StatusChangedDelegate(AddressOf OnServiceStatusChanged), serviceName, status)
             Return
         End If
         Select Case serviceName
@@ -120,7 +119,7 @@ Partial Public Class frmMain
                     ' Its link is ended as the monitor's is below, so its thread ends with the service.
                     _coreUiControl.Stop(0)
                 End If
-                ApplyMonitorStatus(Me.tslUI, "UI", False)
+                ApplyMonitorStatus(Me.tsslHostServiceStatus, "UI", False)
             Case "CabineTRACKHostMonitor"
                 If _monitorServiceMonitor.Status = ServiceControllerStatus.Running Then
                     _coreMonitorControl = New CoreMonitorControl(App.Configuration.CoreMonitorEndpointName)
@@ -136,7 +135,7 @@ Partial Public Class frmMain
                     ' timeout: the link is ended here, so an acknowledgement now fails at once.
                     _coreMonitorControl.Stop(0)
                 End If
-                ApplyMonitorStatus(Me.tslMisc, "Monitor", False)
+                ApplyMonitorStatus(Me.tsslMonitorServiceStatus, "Monitor", False)
         End Select
     End Sub
 
@@ -145,13 +144,13 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub OnAlarmGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
-        ' Column 0 holds the alarm key used to build the acknowledgement, so only clicks there
+        ' The identifier column holds the alarm key used to build the acknowledgement, so only clicks there
         ' acknowledge; a click on the column's header (row -1) has no key.
-        If e.ColumnIndex = 0 AndAlso e.RowIndex >= 0 Then
-            Dim observation As New AlarmObservation(Me.dgvAlarms.Item(0, e.RowIndex).Value.ToString(), "Operator", DateTime.Now)
+        If e.ColumnIndex = Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER AndAlso e.RowIndex >= 0 Then
+            Dim observation As New AlarmObservation(Me.dgvStationStatus.Item(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER, e.RowIndex).Value.ToString(), "Operator", DateTime.Now)
             ' The row changes only when the acknowledgement succeeds; with no monitor seen yet, none does.
             If _coreMonitorControl?.AcknowledgeAlarm(observation) Then
-                ApplyAlarmState(Me.dgvAlarms.Rows(e.RowIndex), observation)
+                ApplyAlarmState(Me.dgvStationStatus.Rows(e.RowIndex), observation)
             End If
         End If
     End Sub
@@ -165,12 +164,10 @@ Partial Public Class frmMain
             Me.BeginInvoke(New CoreUIControl.ConnectionStatusChangedDelegate(AddressOf OnUiConnectionStatusChanged), sender, connected)
             Return
         End If
-        ApplyMonitorStatus(Me.tslUI, "UI Connection", connected)
-        Dim stations As List(Of StationInfo)
+        ApplyMonitorStatus(Me.tsslHostServiceStatus, "UI Connection", connected)
         ' Lists are filled only on connect; on disconnect the existing rows stay as they are.
         If connected Then
-            stations = _coreUiControl.GetStations()
-            For Each station As StationInfo In stations
+            For Each station As StationInfo In _coreUiControl.GetStations()
                 UpdateStationRow(station)
             Next
             ' The monitor's open alarms are painted on the rows just listed, whichever link connected first.
@@ -183,11 +180,9 @@ Partial Public Class frmMain
             Me.BeginInvoke(New CoreMonitorControl.ConnectionStatusChangedDelegate(AddressOf OnMonitorConnectionStatusChanged), sender, connected)
             Return
         End If
-        ApplyMonitorStatus(Me.tslMisc, "Monitor", connected)
-        Dim alarms As List(Of AlarmObservation)
+        ApplyMonitorStatus(Me.tsslMonitorServiceStatus, "Monitor", connected)
         If connected Then
-            alarms = _coreMonitorControl.GetAlarms()
-            For Each alarm As AlarmObservation In alarms
+            For Each alarm As AlarmObservation In _coreMonitorControl.GetAlarms()
                 UpdateAlarmRow(alarm)
             Next
         End If

@@ -46,13 +46,13 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub OnStationAlarm(cnt As AlarmObservation)
+    Private Sub OnStationAlarm(alarm As AlarmObservation)
         Try
             ' Alarms are marshalled to the UI thread in the same way as station events.
             If InvokeRequired Then
-                BeginInvoke(New StationAlarmDelegate(AddressOf OnStationAlarm), cnt)
+                BeginInvoke(New StationAlarmDelegate(AddressOf OnStationAlarm), alarm)
             Else
-                UpdateAlarmRow(cnt)
+                UpdateAlarmRow(alarm)
             End If
         Catch ex As Exception
         End Try
@@ -68,10 +68,10 @@ Partial Public Class frmMain
 
         _databaseManager.TestConnection(SettingsFileLocator.BuildConnectionString(), 0)
 
-        ApplyUiStatus(tsslDatabase, "", _databaseManager.IsConnected)
+        ApplyUiStatus(tsslDatabaseStatus, "", _databaseManager.IsConnected)
         ' Both services show as not running until their monitors report a status change.
-        ApplyMonitorStatus(tsslCoreService, "", False)
-        ApplyMonitorStatus(tsslMonitorService, "", False)
+        ApplyMonitorStatus(tsslHostServiceStatus, "", False)
+        ApplyMonitorStatus(tsslMonitorServiceStatus, "", False)
 
         _hostServiceMonitor = ServiceMonitor.getService(My.Resources.CoreService)
 
@@ -120,22 +120,22 @@ Partial Public Class frmMain
 
     Private Sub AddStationRow(sta As StationInfo)
         Dim row As DataGridViewRow = New DataGridViewRow()
-        row.CreateCells(dgvStations)
+        row.CreateCells(dgvStationStatus)
         ' Layout is suspended while the row is added and rows are reloaded, so the form lays out
         ' once.
         SuspendLayout()
         BindStationInfo(row, sta)
-        dgvStations.Rows.Add(row)
+        dgvStationStatus.Rows.Add(row)
         LoadRowsFromConfig()
         ResumeLayout()
     End Sub
 
-    Private Sub UpdateAlarmRow(cnt As AlarmObservation)
+    Private Sub UpdateAlarmRow(alarm As AlarmObservation)
         ' Alarms find their row by station name, not by key. An alarm for a station with no row is
         ' dropped.
-        Dim row As DataGridViewRow = FindRowByName(cnt.Station)
+        Dim row As DataGridViewRow = FindRowByName(alarm.Station)
         If row IsNot Nothing Then
-            ApplyAlarmState(row, cnt)
+            ApplyAlarmState(row, alarm)
         End If
     End Sub
 
@@ -153,7 +153,7 @@ Partial Public Class frmMain
         Dim row As DataGridViewRow = FindRowByKey(sta.StnID)
         ' Removing a station that has no row does nothing.
         If row IsNot Nothing Then
-            dgvStations.Rows.Remove(row)
+            dgvStationStatus.Rows.Remove(row)
         End If
     End Sub
 
@@ -180,10 +180,10 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub ApplyAlarmState(row As DataGridViewRow, cnt As AlarmObservation)
+    Private Sub ApplyAlarmState(row As DataGridViewRow, alarm As AlarmObservation)
         ' Every alarm type except Cleared paints column 6 white on red. Cleared restores black on
         ' white.
-        Select Case cnt.AlarmType
+        Select Case alarm.AlarmType
             Case AlarmObservation.ObservationType.Cleared
                 SetCellColors(row.Cells(6), Nothing, Color.White, Color.Black, Nothing)
             Case AlarmObservation.ObservationType.HighTemperature

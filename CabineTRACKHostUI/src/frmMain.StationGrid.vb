@@ -31,7 +31,7 @@ Partial Public Class frmMain
             ' Alias
             row.Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Style.ForeColor = Color.Black
             row.Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Style.BackColor = Color.White
-            row.Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Value = "" & config.StationAlias
+            row.Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Value = config.StationAlias
         Else
             ' Alias
             row.Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Style.ForeColor = Color.White
@@ -200,13 +200,13 @@ Partial Public Class frmMain
             Dim row As DataGridViewRow = FindRowByName(stationName)
             ' A name with no matching row is skipped and does not use up a slot.
             If row IsNot Nothing Then
-                dgvGlobalLinkageStationsList.Rows.Remove(row)
-                dgvGlobalLinkageStationsList.Rows.Insert(insertIndex, row)
+                dgvStationStatus.Rows.Remove(row)
+                dgvStationStatus.Rows.Insert(insertIndex, row)
                 insertIndex += 1
             End If
         Next
         ' Repaints the grid once, after all the moves.
-        dgvGlobalLinkageStationsList.Refresh()
+        dgvStationStatus.Refresh()
         ' Unlock configuration changes
         Me.ConfigurationIsBeingModifiedUnlock()
     End Sub
@@ -217,13 +217,13 @@ Partial Public Class frmMain
 
     ' 
     ' Retrieves the index for a linkage station row
-    Private Function FindColumnIndex(
+    Private Function FindRowIndex(
             ByVal name As String
     ) As Integer
         ' For each row
-        For index As Integer = 0 To dgvGlobalLinkageStationsList.Rows.Count - 1
+        For index As Integer = 0 To dgvStationStatus.Rows.Count - 1
             ' If row column "Identifier" matches searched value
-            If dgvGlobalLinkageStationsList.Rows(index).Cells(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER).Value.ToString().ToUpper() = name.ToUpper() Then
+            If dgvStationStatus.Rows(index).Cells(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER).Value.ToString().ToUpper() = name.ToUpper() Then
                 ' return current index
                 Return index
             End If
@@ -233,14 +233,14 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Matches the identifier exactly, including case, unlike FindColumnIndex, which ignores case.
+    ''' Matches the identifier exactly, including case, unlike FindRowIndex, which ignores case.
     ''' Returns the first match or Nothing.
     ''' </summary>
     Private Function FindRowByName(
             ByVal name As String
     ) As DataGridViewRow
         ' For each row
-        For Each row As DataGridViewRow In dgvGlobalLinkageStationsList.Rows
+        For Each row As DataGridViewRow In dgvStationStatus.Rows
             ' If row column "Identifier" matches searched value
             If row.Cells(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER).Value.ToString() = name Then
                 ' return current row
@@ -259,7 +259,7 @@ Partial Public Class frmMain
             ByVal key As String
     ) As DataGridViewRow
         ' For each row
-        For Each row As DataGridViewRow In dgvGlobalLinkageStationsList.Rows
+        For Each row As DataGridViewRow In dgvStationStatus.Rows
             ' If row column matches searched value
             If row.Cells(Constants.GLOBAL_COLUMN_INDEX_LINKAGESTATION_CACHED_CONFIG).Value.ToString() = key Then
                 ' return current row

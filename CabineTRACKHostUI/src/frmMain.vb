@@ -39,7 +39,7 @@ Partial Public Class frmMain
     Friend WithEvents SetLogLevelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 
 #Region "Class Fields"
-    Private _featureEnabled As Boolean
+    Private _minimizeToSysTray As Boolean
 
     Private _minToSysTrayManager As MinToSysTrayMgr
 
@@ -103,23 +103,23 @@ Partial Public Class frmMain
     Protected Property MinimizeToSysTray() As Boolean
 
         Get
-            Return _featureEnabled
+            Return _minimizeToSysTray
         End Get
 
         Set(ByVal value As Boolean)
 
             ' The early exit breaks the loop with chkMinimizeToSysTray.CheckedChanged, which
             ' writes back into this property.
-            If _featureEnabled = value Then Exit Property
+            If _minimizeToSysTray = value Then Exit Property
 
 
-            _featureEnabled = value
+            _minimizeToSysTray = value
 
-            ' The manager may not exist yet; the flag is still stored in _featureEnabled and the
+            ' The manager may not exist yet; the flag is still stored in _minimizeToSysTray and the
             ' check box is still updated.
-            If _minToSysTrayManager IsNot Nothing Then _minToSysTrayManager.MinimizeToSysTray = _featureEnabled
+            If _minToSysTrayManager IsNot Nothing Then _minToSysTrayManager.MinimizeToSysTray = _minimizeToSysTray
 
-            chkMinimizeToSysTray.Checked = _featureEnabled
+            chkMinimizeToSysTray.Checked = _minimizeToSysTray
 
         End Set
 
@@ -138,7 +138,7 @@ Partial Public Class frmMain
         Dim objForm As New frmEditStations()
 
         Try
-            Dim dlgResult = objForm.ShowDialog()
+            objForm.ShowDialog()
 
             ' IsChanged is checked whichever button closed the dialog, so the grid reloads from
             ' config only when the dialog reports a change.
@@ -147,8 +147,8 @@ Partial Public Class frmMain
             End If
 
             ' The export runs after any reload, and only when the dialog asks for it.
-            If objForm.IsUnitExport Then
-                _coreUiControl.ExportUnitSetting()
+            If objForm.IsStationListReloadNeeded Then
+                _coreUiControl.UpdateStationList()
             End If
 
         Finally
@@ -162,7 +162,7 @@ Partial Public Class frmMain
         Dim objForm As New frmOptions()
 
         Try
-            Dim dlgResult = objForm.ShowDialog()
+            objForm.ShowDialog()
 
         Finally
             If objForm IsNot Nothing Then objForm.Dispose()

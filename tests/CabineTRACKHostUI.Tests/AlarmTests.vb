@@ -63,11 +63,11 @@ Public Class AlarmTests
     End Function
 
     Private Shared Function AlarmCell(Form As frmMain, Row As Integer) As DataGridViewCell
-        Return Form.dgvStations.Rows(Row).Cells(6)
+        Return Form.dgvStationStatus.Rows(Row).Cells(6)
     End Function
 
     Private Shared Sub ClickCell(Form As frmMain, Column As Integer, Row As Integer)
-        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form.dgvStations, {New DataGridViewCellEventArgs(Column, Row)})
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form.dgvStationStatus, {New DataGridViewCellEventArgs(Column, Row)})
     End Sub
 
     <Fact>
@@ -88,11 +88,11 @@ Public Class AlarmTests
             Assert.True(PumpUntil(Function() AlarmCell(Form, 1).Style.BackColor = Color.Red))
             ClickCell(Form, 6, 0)
             ' A click on the column's header comes with row -1.
-            GetType(frmMain).GetMethod("OnAlarmGridCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {Form.dgvStations, New DataGridViewCellEventArgs(0, -1)})
+            GetType(frmMain).GetMethod("OnAlarmGridCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form, {Form.dgvStationStatus, New DataGridViewCellEventArgs(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER, -1)})
             Assert.Empty(Monitor.Acknowledged)
-            ClickCell(Form, 0, 1)
+            ClickCell(Form, Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER, 1)
             Assert.Equal(Color.Red, AlarmCell(Form, 1).Style.BackColor)
-            ClickCell(Form, 0, 0)
+            ClickCell(Form, Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER, 0)
             Assert.Equal({"B", "A"}, Monitor.Acknowledged)
             Assert.Equal(Color.White, AlarmCell(Form, 0).Style.BackColor)
         End Using

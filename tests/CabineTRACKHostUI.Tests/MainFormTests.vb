@@ -29,7 +29,7 @@ Public Class MainFormTests
                         Form.mnuFileExit.PerformClick()
                     End Sub)
         Assert.True(Ui.Join(10000), "File > Exit ends the application")
-        Assert.Contains("33, 44, 700, 500", File.ReadAllText(Directory.GetFiles(SettingsFileLocator.GetSettingsFilePath(), "*.config").Single()))
+        Assert.Contains("33, 44, 700, 500", File.ReadAllText(Directory.GetFiles(SettingsFileLocator.GetSettingsFolder(), "*.config").Single()))
         Dim Again As frmMain = ShowMainForm()
         Assert.Equal(Moved, Again.Bounds)
         ' Items of the earlier layout whose names differ only by case stay two items.

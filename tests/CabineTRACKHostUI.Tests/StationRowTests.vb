@@ -16,7 +16,7 @@ Public Class StationRowTests
         Raise(Form, StationEventType.Updated, Station("A", StationAlias:="Line 1"))
         Raise(Form, StationEventType.Deleted, Station("a"))
         Assert.Equal("A", RowNames(Form))
-        Assert.Equal("Line 1", Form.dgvStations.Rows(0).Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Value)
+        Assert.Equal("Line 1", Form.dgvStationStatus.Rows(0).Cells(Constants.GLOBAL_COLUMN_INDEX_ALIAS).Value)
         Raise(Form, StationEventType.Deleted, Station("A"))
         Assert.Equal("", RowNames(Form))
     End Sub

@@ -109,11 +109,11 @@ Public Module UiHarness
     End Sub
 
     Public Function CellColor(Form As frmMain, Row As Integer, Column As Integer) As Color
-        Return Form.dgvStations.Rows(Row).Cells(Column).Style.BackColor
+        Return Form.dgvStationStatus.Rows(Row).Cells(Column).Style.BackColor
     End Function
 
     Public Function RowNames(Form As frmMain) As String
-        Return String.Join(";", Form.dgvStations.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value))
+        Return String.Join(";", Form.dgvStationStatus.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(Constants.GLOBAL_COLUMN_INDEX_IDENTIFIER).Value))
     End Function
 
 End Module

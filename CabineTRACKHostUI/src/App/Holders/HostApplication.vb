@@ -30,12 +30,12 @@ Namespace App.Holders
             End Get
         End Property
 
-        Public Shared Sub EnsureMainFormShown()
+        Public Shared Sub CloseMainForm()
             If currentApp.MainForm IsNot Nothing Then
                 If currentApp.MainForm.InvokeRequired Then
                     ' Invoke blocks until the UI thread reruns this method, where InvokeRequired
                     ' is false and the Dispose branch runs.
-                    Dim invokeResult As Object = currentApp.MainForm.Invoke(New MethodInvoker(AddressOf EnsureMainFormShown))
+                    currentApp.MainForm.Invoke(New MethodInvoker(AddressOf CloseMainForm))
                     Return
                 End If
                 ' Disposing the main form closes it, and with ShutdownStyle AfterMainFormCloses
@@ -82,36 +82,32 @@ Namespace App.Holders
             If Not CabineTRACK_Host_UI.App.Configuration.SettingsUpgraded Then
                 CabineTRACK_Host_UI.App.Configuration.SettingsUpgraded = True
                 CabineTRACK_Host_UI.App.Configuration.CoreEndpointName =
-                    Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.Setting)
+                    My.Settings.CoreEndpointName
                 ' The stored database setting is an encrypted connection string; after decryption
                 ' the builder splits it into server, catalog and credentials.
-                Dim builder As New SqlConnectionStringBuilder(Library.Security.Encryption.DecryptString(
-                                                                  Library.Interfaces.FileService.Instance.GetString(
-                                                                      CloudWatchBase.DatabaseSetting)))
+                Dim builder As New SqlConnectionStringBuilder(Library.Security.Encryption.DecryptString(My.Settings.DBConnString))
                 CabineTRACK_Host_UI.App.Configuration.SQLDataSource = builder.DataSource
                 CabineTRACK_Host_UI.App.Configuration.SQLIntegratedSecurity = builder.IntegratedSecurity
                 CabineTRACK_Host_UI.App.Configuration.SQLInitialCatalog = builder.InitialCatalog
                 CabineTRACK_Host_UI.App.Configuration.SQLUser = builder.UserID
                 CabineTRACK_Host_UI.App.Configuration.SQLPassword = builder.Password
                 CabineTRACK_Host_UI.App.Configuration.CoreMonitorEndpointName =
-                    Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerSetting)
+                    My.Settings.CoreMonitorEndpointName
                 CabineTRACK_Host_UI.App.Configuration.BrokerUsername =
-                    Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerUsernameSetting)
+                    My.Settings.BrokerUsername
                 ' The broker password is stored encrypted and decrypted here before it is saved.
                 CabineTRACK_Host_UI.App.Configuration.BrokerPassword =
-                    Library.Security.Encryption.DecryptString(
-                        Library.Interfaces.FileService.Instance.GetString(CloudWatchBase.BrokerPasswordSetting))
+                    Library.Security.Encryption.DecryptString(My.Settings.BrokerPassword)
 
-                Dim saved As Boolean = CabineTRACK_Host_UI.App.Configuration.Write()
+                CabineTRACK_Host_UI.App.Configuration.Write()
             End If
 
             Return MyBase.OnStartup(eventArgs)
         End Function
 
         Protected Overrides Function OnUnhandledException(ByVal e As ApplicationServices.UnhandledExceptionEventArgs) As Boolean
-            Dim result As DialogResult =
-                    MessageBox.Show(String.Format("Message: {0}", e.Exception.Message), "Unhandled exception",
-                                    MessageBoxButtons.YesNo, MessageBoxIcon.Error)
+            MessageBox.Show(String.Format("Message: {0}", e.Exception.Message), "Unhandled exception",
+                    MessageBoxButtons.YesNo, MessageBoxIcon.Error)
             Return MyBase.OnUnhandledException(e)
         End Function
     End Class
