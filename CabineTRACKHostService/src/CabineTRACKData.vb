@@ -33,7 +33,6 @@ Public Class CabineTRACKData
 	''' Nothing.
 	''' </summary>
 	Public Function GetItemBaseRecord(ItemBase As String) As RFIDItemBaseRecord Implements ICabineTRACKData.GetItemBaseRecord
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim ibr As New RFIDItemBaseRecord
 		Using conn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 			Using cmd As New SqlCommand(RFIDConstants.ProcNameGetItemBaseRecord, conn)
@@ -67,7 +66,6 @@ Public Class CabineTRACKData
 				End Using
 			End Using
 		End Using
-		stpw.Stop()
 		Return ibr
 	End Function
 
@@ -76,7 +74,6 @@ Public Class CabineTRACKData
 	''' Returns one record per row, in the order the procedure returns them.
 	''' </summary>
 	Public Function GetItemBaseTable() As ItemBaseTable Implements ICabineTRACKData.GetItemBaseTable
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim ibt As New ItemBaseTable
 		Using conn As New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 			Using cmd As New SqlCommand(RFIDConstants.ProcNameGetItemBaseTable, conn)
@@ -109,12 +106,10 @@ Public Class CabineTRACKData
 				End Using
 			End Using
 		End Using
-		stpw.Stop()
 		Return ibt
 	End Function
 	Public Function GetAllItemBaseNumbers() As List(Of String) Implements ICabineTRACKData.GetAllItemBaseNumbers
 		'Worker function for TAG utility.  Returns all the itembase numbers as a listing that can easily be looped through to build the labels.
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim ltrRetval As List(Of String) = New List(Of String)
 		Using conn As SqlConnection = New SqlConnection(ConfigHelper.GetDefaultConnectionString())
 			' This uses the same procedure as the full table but reads only the item base column.
@@ -128,7 +123,6 @@ Public Class CabineTRACKData
 				End Using
 			End Using
 		End Using
-		stpw.Stop()
 		Return ltrRetval
 	End Function
 
@@ -140,7 +134,6 @@ Public Class CabineTRACKData
 	End Function
 
 	Public Function SetStationStatus_v2(ByVal Status As ClientStatus) As StationReply_v2 Implements ICabineTRACKData.SetStationStatus_v2
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIp As String = GetClientIpAddress()
 		Dim strrRetVal As StationReply_v2 = ReplyFactory.NewStationReply_v2(ErrorCode.NoError, ErrorMessage.Success)
 
@@ -156,7 +149,6 @@ Public Class CabineTRACKData
 				RaiseEvent ClientStatusUpdate(strStationIp, Status.UpTime, Status.IsEnabled, Status.IsRunning, Status.ReaderOnLine, Status.SoftwareVersion, Status.FirmwareVersion)
 			End If
 		End If
-		stpw.Stop()
 
 		strrRetVal.CurrentTime = Date.Now
 		Return strrRetVal
@@ -177,7 +169,6 @@ Public Class CabineTRACKData
 	''' the save comes last.
 	''' </summary>
 	Public Function LogTagObservation_v2(TagObs As TagObservation) As StationReply_v2 Implements ICabineTRACKData.LogTagObservation_v2
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIp As String = GetClientIpAddress()
 		Dim strrRetVal As StationReply_v2 = ReplyFactory.NewStationReply_v2(ErrorCode.NoError, ErrorMessage.Success)
 
@@ -224,7 +215,6 @@ Public Class CabineTRACKData
 				End If
 			End If
 		End If
-		stpw.Stop()
 		strrRetVal.CurrentTime = Date.Now
 		Return strrRetVal
 	End Function
@@ -359,7 +349,6 @@ Public Class CabineTRACKData
 	''' offline either way.
 	''' </summary>
 	Public Function StationLogOff() As StationReply Implements ICabineTRACKData.StationLogOff
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIp As String = GetClientIpAddress()
 		Dim strrRetVal As StationReply = MultiReaderFactory.NewStationReply(ErrorMessage.Station_IP_Was_Never_Set_By_Client)
 
@@ -373,7 +362,6 @@ Public Class CabineTRACKData
 				strrRetVal.ErrorMsg = Nothing
 			End If
 		End If
-		stpw.Stop()
 		RaiseEvent ClientConnectionChanged(strStationIp, False)
 		strrRetVal.CurrentTime = Date.Now
 		Return strrRetVal
@@ -383,7 +371,6 @@ Public Class CabineTRACKData
 	''' Nothing.
 	''' </summary>
 	Public Function StationLogOn_v2() As StationLogOnReply Implements ICabineTRACKData.StationLogOn_v2
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIp As String = GetClientIpAddress()
 		Dim strrRetVal As StationLogOnReply = ReplyFactory.NewStationLogOnReply(ErrorCode.Station_IP_Was_Never_Set_By_Client, ErrorMessage.Station_IP_Was_Never_Set_By_Client)
 
@@ -407,7 +394,6 @@ Public Class CabineTRACKData
 
 			End If
 		End If
-		stpw.Stop()
 		' The connection event reports logged on only when the reply ended without error.
 		RaiseEvent ClientConnectionChanged(strStationIp, strrRetVal.IsOkay = True)
 		strrRetVal.CurrentTime = Date.Now
@@ -415,7 +401,6 @@ Public Class CabineTRACKData
 	End Function
 
 	Public Function StationLogOn() As StationReply Implements ICabineTRACKData.StationLogOn
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIp As String = GetClientIpAddress()
 		' This reply starts as an error. IsError is cleared only when the station is found.
 		Dim strrRetVal As StationReply = MultiReaderFactory.NewStationReply(ErrorMessage.Station_IP_Was_Never_Set_By_Client)
@@ -434,7 +419,6 @@ Public Class CabineTRACKData
 				strrRetVal.StationAlias = stcCurr.StationAlias
 			End If
 		End If
-		stpw.Stop()
 		RaiseEvent ClientConnectionChanged(strStationIp, strrRetVal.IsError = False)
 		strrRetVal.CurrentTime = Date.Now
 		Return strrRetVal
@@ -548,7 +532,6 @@ Public Class CabineTRACKData
 	''' error returns 0, the same as a tag with no repairs.
 	''' </summary>
 	Public Function GetTagRepairCount(TagUniqueId As ULong) As Integer Implements ICabineTRACKData.GetTagRepairCount
-		Dim stpw As Stopwatch = Stopwatch.StartNew()
 		Dim strStationIP As String = GetClientIpAddress()
 		Dim intRetVal As Integer = 0
 		Try
@@ -564,7 +547,6 @@ Public Class CabineTRACKData
 		Catch ex As Exception
 			Logger.Log(Logger.LogLevel.Error, PROCESSING_EXCEPTION_OCCURED_F1, ex)
 		End Try
-		stpw.Stop()
 		Return intRetVal
 	End Function
 

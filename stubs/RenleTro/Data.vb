@@ -1,5 +1,5 @@
 ' Stand-in for the maker's data library (RenleTro.Data): a SQL Server connection manager that
-' remembers the connection string it last tested and whether that database could be reached.
+' remembers the last connection string that tested good, and whether the database could be reached.
 Imports System.Data.SqlClient
 
 Namespace RenleTro.Data
@@ -60,7 +60,7 @@ Namespace RenleTro.Data
                 Using Conn As New SqlConnection(mConnectionString), Cmd As New SqlCommand(Query, Conn)
                     If Scalar Then Cmd.Parameters.AddWithValue("@Value", If(Value, DBNull.Value))
                     Conn.Open()
-                    Dim Result As Object = If(Scalar, Cmd.ExecuteScalar(), CObj(Cmd.ExecuteNonQuery()))
+                    Dim Result As Object = If(Scalar, Cmd.ExecuteScalar(), Cmd.ExecuteNonQuery())
                     SetState(Nothing)
                     Return Result
                 End Using
