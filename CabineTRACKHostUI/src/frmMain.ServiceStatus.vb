@@ -99,7 +99,7 @@ Partial Public Class frmMain
             Return
         End If
         Select Case serviceName
-            Case "CabineTRACKHost"
+            Case My.Resources.CoreService
                 ' Reads the monitor's current Status instead of the status argument, so a queued
                 ' call acts on the latest state.
                 If _hostServiceMonitor.Status = ServiceControllerStatus.Running Then
@@ -120,7 +120,7 @@ Partial Public Class frmMain
                     _coreUiControl.Stop(0)
                 End If
                 ApplyMonitorStatus(Me.tsslHostServiceStatus, "UI", False)
-            Case "CabineTRACKHostMonitor"
+            Case My.Resources.MonitorService
                 If _monitorServiceMonitor.Status = ServiceControllerStatus.Running Then
                     _coreMonitorControl = New CoreMonitorControl(App.Configuration.CoreMonitorEndpointName)
                     AddHandler _coreMonitorControl.ConnectionStatusChanged, AddressOf OnMonitorConnectionStatusChanged
